@@ -18,8 +18,12 @@ Module Variables
     Public intervaloSemaforo As Integer = 1
     Public serviceUrl As String = ""
 
-    Public Const Url As String = "http://service.example/mobile/act.v3.php"
-    Public Const UrlBackUp As String = "http://backup.example/mobile/act.v3.php"
+    ''' <summary>
+    ''' The service's normal and backup addresses; the settings DORTETRO_URL and DORTETRO_URL_BACKUP
+    ''' (environment variables) point them elsewhere.
+    ''' </summary>
+    Public Url As String = If(Environment.GetEnvironmentVariable("DORTETRO_URL"), "http://service.example/mobile/act.v3.php")
+    Public UrlBackUp As String = If(Environment.GetEnvironmentVariable("DORTETRO_URL_BACKUP"), "http://backup.example/mobile/act.v3.php")
 
     Public cad_titular_informe As String = String.Empty
 

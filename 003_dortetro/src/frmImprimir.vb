@@ -26,12 +26,12 @@ Public Class frmImprimir
             lp.Open()
             Dim bExist As Boolean = False
             Dim _CodeBase As String
-            ' The path of the running assembly. Everything up to its last backslash is the
-            ' application folder, for example "\Program Files\App\App.exe" gives "\Program
-            ' Files\App". With no backslash, LastIndexOf returns -1 and Substring throws.
+            ' The path of the running assembly. Everything up to its last directory separator is
+            ' the application folder, for example "\Program Files\App\App.exe" gives "\Program
+            ' Files\App".
             _CodeBase = System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase
             Dim dir As String
-            dir = _CodeBase.Substring(0, _CodeBase.LastIndexOf("\"))
+            dir = _CodeBase.Substring(0, _CodeBase.LastIndexOf(IO.Path.DirectorySeparatorChar))
 
 
             bExist = IO.File.Exists(dir + "\Resources\logo_impresion.bmp")

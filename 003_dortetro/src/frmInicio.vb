@@ -153,16 +153,16 @@ Public Class frmInicio
         End Try
 
 
-        serviceUrl = "http://servicio.example/mobile/act.v3.php"
+        serviceUrl = Url
         senseHeaderCtrl.Text = "TRANSPORTES EJEMPLO"
 
         If modo_app = 1 Then
-            serviceUrl = "http://backup.example/mobile/act.v3.php"
+            serviceUrl = UrlBackUp
             senseHeaderCtrl.Text = "TRANSPORTES EJEMPLO (B)"
         End If
 
-        If (tecladoNumericoIntermec.CN50KeyboardPlane.GetCurrentPlane() <> tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlanes.Numbers) Then
-            tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlane = tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlanes.Numbers
+        If (tecladoNumericoIntermec.CN50KeyboardPlane.GetCurrentPlane() <> tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlanes.SP1) Then
+            tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlane = tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlanes.SP1
         End If
         Cursor.Current = Cursors.Default
 
@@ -423,7 +423,7 @@ Public Class frmInicio
             End If
 
             Dim strExeFolder As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
-            Dim i As Integer = strExeFolder.LastIndexOf("\")
+            Dim i As Integer = strExeFolder.LastIndexOf(IO.Path.DirectorySeparatorChar)
             Dim strBaseFolder As String = strExeFolder.Substring(0, i)
 
             Dim myProcess As New System.Diagnostics.Process()
@@ -444,7 +444,7 @@ Public Class frmInicio
         Else
             If xmlString <> "ERROR ENVIO" Then
                 Dim strExeFolder As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
-                Dim i As Integer = strExeFolder.LastIndexOf("\")
+                Dim i As Integer = strExeFolder.LastIndexOf(IO.Path.DirectorySeparatorChar)
                 Dim strBaseFolder As String = strExeFolder.Substring(0, i)
 
                 Dim myProcess As New System.Diagnostics.Process()
@@ -487,7 +487,7 @@ Public Class frmInicio
 
 
         Dim strExeFolder As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
-        Dim i As Integer = strExeFolder.LastIndexOf("\")
+        Dim i As Integer = strExeFolder.LastIndexOf(IO.Path.DirectorySeparatorChar)
         Dim strBaseFolder As String = strExeFolder.Substring(0, i)
 
         Dim myProcess As New System.Diagnostics.Process()
@@ -975,11 +975,11 @@ Public Class frmInicio
                         com.CommandText = sql
                         com.ExecuteNonQuery()
 
-                        serviceUrl = "http://backup.example/mobile/act.v3.php"
+                        serviceUrl = UrlBackUp
                         senseHeaderCtrl.Text = "TRANSPORTES EJEMPLO (B)"
                         modo_app = 1
                     Catch ex As Exception
-                        serviceUrl = "http://servicio.example/mobile/act.v3.php"
+                        serviceUrl = Url
                     End Try
 
                 End If
@@ -990,11 +990,11 @@ Public Class frmInicio
                         sql = "update modo_app set modo_back='0'"
                         com.CommandText = sql
                         com.ExecuteNonQuery()
-                        serviceUrl = "http://servicio.example/mobile/act.v3.php"
+                        serviceUrl = Url
                         senseHeaderCtrl.Text = "TRANSPORTES EJEMPLO"
                         modo_app = 0
                     Catch ex As Exception
-                        serviceUrl = "http://backup.example/mobile/act.v3.php"
+                        serviceUrl = UrlBackUp
                     End Try
 
                 End If

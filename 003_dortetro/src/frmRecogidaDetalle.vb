@@ -591,7 +591,7 @@ Public Class frmRecogidaDetalle
         Dim path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
 
         'Localizamos la posición del último separador de directorio.
-        Dim v_pos_barra = path.LastIndexOf("\")
+        Dim v_pos_barra = path.LastIndexOf(IO.Path.DirectorySeparatorChar)
 
         ' GetDirectoryName already gives the executable's folder, and this cuts off its last
         ' segment, leaving the parent. For example, "\Program Files\app" becomes "\Program Files".
@@ -623,7 +623,7 @@ Public Class frmRecogidaDetalle
         Dim path = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
 
         'Localizamos la posición del último separador de directorio.
-        Dim v_pos_barra = path.LastIndexOf("\")
+        Dim v_pos_barra = path.LastIndexOf(IO.Path.DirectorySeparatorChar)
 
         ' This takes the parent of the executable's folder, the same as in the print handler. The
         ' sync tool lives in a sibling folder there.

@@ -151,8 +151,8 @@ Public Class frmRutas
         Variables.codigo_impr_ruta = ""
 
         'Reseteamos el estado del teclado para que al cargar la siguiente pantalla los datos se puedan teclear libremente
-        If Not tecladoNumericoIntermec.CN50KeyboardPlane.GetCurrentPlane() = tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlanes.MAIN Then
-            tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlane = tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlanes.MAIN
+        If Not tecladoNumericoIntermec.CN50KeyboardPlane.GetCurrentPlane() = tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlanes.Normal Then
+            tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlane = tecladoNumericoIntermec.CN50KeyboardPlane.KeyBoardPlanes.Normal
         End If
 
         cn = New SqlCeConnection(Variables.connectionString)
