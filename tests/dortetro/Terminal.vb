@@ -71,7 +71,19 @@ Public NotInheritable Class Terminal
     End Sub
 
     Private Shared Sub Reset()
-        If Not frmRutas.IsNothing AndAlso frmRutas.GetInstance.tmrTickerEnvio IsNot Nothing Then frmRutas.GetInstance.tmrTickerEnvio.Enabled = False
+        If Not frmRutas.IsNothing AndAlso frmRutas.GetInstance.tmrTickerEnvio IsNot Nothing Then
+            ' Lets a sending still under way finish, so that it can't reach the next test's database;
+            ' its end turns the timer on again.
+            frmRutas.GetInstance.tmrTickerEnvio.Enabled = False
+            Dim limit As DateTime = DateTime.Now.AddSeconds(15)
+            Dim idle As Integer = 0
+            While idle < 10 AndAlso DateTime.Now < limit
+                idle = If(Query("select * from semaforo where activo=1").Rows.Count = 0, idle + 1, 0)
+                Application.DoEvents()
+                Thread.Sleep(30)
+            End While
+            frmRutas.GetInstance.tmrTickerEnvio.Enabled = False
+        End If
         If Not frmBandejaSalida.IsNothing AndAlso frmBandejaSalida.GetInstance.tmrTickerEnvioBandeja IsNot Nothing Then frmBandejaSalida.GetInstance.tmrTickerEnvioBandeja.Enabled = False
         If Not frmRecogidaDetalle.IsNothing AndAlso frmRecogidaDetalle.GetInstance.tmrTickerImprimir IsNot Nothing Then frmRecogidaDetalle.GetInstance.tmrTickerImprimir.Enabled = False
         frmTrasvase.KillInstance()
@@ -179,5 +191,18 @@ Public NotInheritable Class Terminal
         LogIn("juan", "1234")
         Tap(frmRutas.GetInstance, route)
         Return frmRecogidas.GetInstance
+    End Function
+
+    ''' <summary>Opens a pending pickup of the pickups screen, fills it in and saves it with "Guardar".</summary>
+    Public Shared Function SavePickup(ByVal recogidas As frmRecogidas, ByVal farm As String, ByVal litros As String, ByVal temperatura As String, ByVal ParamArray tanks As Integer()) As frmRecogidaDetalle
+        Tap(recogidas, farm)
+        Dim detalle As frmRecogidaDetalle = frmRecogidaDetalle.GetInstance
+        detalle.txtLitros.Text = litros
+        detalle.txtTemperatura.Text = temperatura
+        For Each tank As Integer In tanks
+            Find(Of CheckBox)(detalle, "chkDeposito" & tank).Checked = True
+        Next
+        detalle.btnGuardar.PerformClick()
+        Return detalle
     End Function
 End Class
