@@ -81,12 +81,7 @@ Public Class PickupTests
     Public Sub SaveAndPrintPrintsTheReceiptTwiceFiveSecondsApartThenGoesBack()
         Terminal.Run(Sub()
                          Dim recogidas As frmRecogidas = Terminal.OpenRoute("RUTA NORTE")
-                         Terminal.Tap(recogidas, "[5001] GANADERIA CASA VELLA")
-                         Dim detalle As frmRecogidaDetalle = frmRecogidaDetalle.GetInstance
-                         detalle.txtLitros.Text = "1250.5"
-                         detalle.txtTemperatura.Text = "4.2"
-                         detalle.chkDeposito1.Checked = True
-                         detalle.chkDeposito3.Checked = True
+                         Dim detalle As frmRecogidaDetalle = Terminal.FillPickup(recogidas, "[5001] GANADERIA CASA VELLA", "1250.5", "4.2", 1, 3)
                          detalle.txtCodMuestra.Text = "M-77"
 
                          detalle.btnImprimir.PerformClick()
@@ -112,10 +107,7 @@ Public Class PickupTests
         Terminal.Run(Sub()
                          Directory.CreateDirectory("PR2Bt_37COL.txt")
                          Dim recogidas As frmRecogidas = Terminal.OpenRoute("RUTA NORTE")
-                         Terminal.Tap(recogidas, "[5001] GANADERIA CASA VELLA")
-                         Dim detalle As frmRecogidaDetalle = frmRecogidaDetalle.GetInstance
-                         detalle.txtLitros.Text = "800"
-                         detalle.chkDeposito2.Checked = True
+                         Dim detalle As frmRecogidaDetalle = Terminal.FillPickup(recogidas, "[5001] GANADERIA CASA VELLA", "800", "", 2)
 
                          detalle.btnImprimir.PerformClick()
 
@@ -129,11 +121,8 @@ Public Class PickupTests
     Public Sub APickupOutsideTheMainRouteIsOnlySavedWithItsReceiptUnderItsOwnPrintCodeAndIsNotQueued()
         Terminal.Run(Sub()
                          Dim recogidas As frmRecogidas = Terminal.OpenRoute("RECOGIDAS FUERA DE RUTA")
-                         Terminal.Tap(recogidas, "[5009] GANADERIA O CASTRO")
-                         Dim detalle As frmRecogidaDetalle = frmRecogidaDetalle.GetInstance
+                         Dim detalle As frmRecogidaDetalle = Terminal.FillPickup(recogidas, "[5009] GANADERIA O CASTRO", "300", "", 4)
                          Assert.False(detalle.btnGuardar.Visible)
-                         detalle.txtLitros.Text = "300"
-                         detalle.chkDeposito4.Checked = True
 
                          detalle.btnImprimir.PerformClick()
 

@@ -26,6 +26,9 @@ Public Class ReportTests
                          Assert.Equal(1L, row("tipo"))
                          Assert.Contains("&depositos=1,3&cisterna=9&litros=3000&", CStr(Terminal.Outbox("trasvase").Single()("variables")))
                          Assert.EndsWith("&tipo=1&codigo_terminal=T01&id_bandeja_salida=" & CStr(Terminal.Outbox("trasvase").Single()("id")), CStr(Terminal.Outbox("trasvase").Single()("variables")))
+
+                         Terminal.Menu(frmRutas.GetInstance, "Envios de Datos")
+                         Assert.Contains(Terminal.ListTexts(frmBandejaSalida.GetInstance), Function(t) t.StartsWith("[5] TRASVASE ") AndAlso t.Contains(" ENLACE "))
                      End Sub)
     End Sub
 

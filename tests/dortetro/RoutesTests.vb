@@ -34,6 +34,28 @@ Public Class RoutesTests
                              Assert.Contains(queued(i) & "&fecha_envio=", received(i))
                          Next
                          Assert.Equal({"inicio_app", "inicio_peticion_actualizacion", "fin_peticion_actualizacion", "fin_actualizacion"}, From q In queued Select q.Split("&"c)(0).Substring(8))
+
+                         Terminal.Menu(frmRutas.GetInstance, "Envios de Datos")
+                         Assert.Equal("Sin envios pendientes.", Terminal.ListTexts(frmBandejaSalida.GetInstance)(1))
+                         Assert.StartsWith("[4] fin_actualizacion ", Terminal.ListTexts(frmBandejaSalida.GetInstance)(3))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ARowTheServiceAnswersKOStaysUnsentAndIsSentAgain()
+        Terminal.Run(Sub()
+                         intervaloEnvio = 1
+                         Terminal.LogIn("juan", "1234")
+                         Dim data As String = File.ReadAllText(Terminal.ServiceData)
+                         File.WriteAllText(Terminal.ServiceData, "<datos>")
+
+                         Dim until As DateTime = DateTime.Now.AddSeconds(2)
+                         Terminal.PumpUntil(Function() DateTime.Now > until)
+                         Assert.Equal(0, Terminal.Query("select * from bandeja_salida where enviado=1").Rows.Count)
+
+                         File.WriteAllText(Terminal.ServiceData, data)
+                         Terminal.PumpUntil(Function() Terminal.Query("select * from bandeja_salida where enviado=0").Rows.Count = 0)
+                         Assert.Equal(4, File.ReadAllLines(Terminal.ServiceLog).Length)
                      End Sub)
     End Sub
 

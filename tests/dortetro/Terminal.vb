@@ -193,8 +193,8 @@ Public NotInheritable Class Terminal
         Return frmRecogidas.GetInstance
     End Function
 
-    ''' <summary>Opens a pending pickup of the pickups screen, fills it in and saves it with "Guardar".</summary>
-    Public Shared Function SavePickup(ByVal recogidas As frmRecogidas, ByVal farm As String, ByVal litros As String, ByVal temperatura As String, ByVal ParamArray tanks As Integer()) As frmRecogidaDetalle
+    ''' <summary>Opens a pickup of the pickups screen and fills it in.</summary>
+    Public Shared Function FillPickup(ByVal recogidas As frmRecogidas, ByVal farm As String, ByVal litros As String, ByVal temperatura As String, ByVal ParamArray tanks As Integer()) As frmRecogidaDetalle
         Tap(recogidas, farm)
         Dim detalle As frmRecogidaDetalle = frmRecogidaDetalle.GetInstance
         detalle.txtLitros.Text = litros
@@ -202,6 +202,12 @@ Public NotInheritable Class Terminal
         For Each tank As Integer In tanks
             Find(Of CheckBox)(detalle, "chkDeposito" & tank).Checked = True
         Next
+        Return detalle
+    End Function
+
+    ''' <summary>Opens a pickup, fills it in and saves it with "Guardar".</summary>
+    Public Shared Function SavePickup(ByVal recogidas As frmRecogidas, ByVal farm As String, ByVal litros As String, ByVal temperatura As String, ByVal ParamArray tanks As Integer()) As frmRecogidaDetalle
+        Dim detalle As frmRecogidaDetalle = FillPickup(recogidas, farm, litros, temperatura, tanks)
         detalle.btnGuardar.PerformClick()
         Return detalle
     End Function
