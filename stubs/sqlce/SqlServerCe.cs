@@ -10,7 +10,7 @@ using Mono.Data.Sqlite;
 
 namespace System.Data.SqlServerCe
 {
-    public class SqlCeConnection : IDisposable
+    public class SqlCeConnection
     {
         internal readonly SqliteConnection Sqlite;
 
@@ -25,7 +25,6 @@ namespace System.Data.SqlServerCe
         public ConnectionState State { get { return Sqlite.State; } }
         public void Open() { Sqlite.Open(); }
         public void Close() { Sqlite.Close(); }
-        public void Dispose() { Sqlite.Dispose(); }
     }
 
     public class SqlCeParameter
