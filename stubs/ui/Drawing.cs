@@ -6,7 +6,7 @@ namespace Microsoft.Drawing
 {
     public interface IImage { }
 
-    public enum BufferDisposalFlag { BufferDisposalFlagNone = 0, BufferDisposalFlagGlobalFree = 1, BufferDisposalFlagLocalFree = 2 }
+    public enum BufferDisposalFlag { BufferDisposalFlagNone = 0 }
 
     public class ImagingFactory
     {

@@ -4,7 +4,7 @@ using System.Windows.Forms;
 
 namespace Microsoft.WindowsCE.Forms
 {
-    public enum InputMode { Default = 0, AlphaCurrent = 1, AlphaT9 = 2, AlphaABC = 3, Numeric = 4 }
+    public enum InputMode { Numeric = 4 }
 
     public static class InputModeEditor
     {
