@@ -2,7 +2,7 @@
 # Installs what is missing, builds every part and runs all tests under Mono in a virtual display.
 set -uo pipefail
 cd "$(dirname "$0")"
-packages="mono-devel libmono-system-windows-forms4.0-cil libmono-sqlite4.0-cil xvfb xauth sqlite3 gcc"
+packages="mono-devel libmono-system-windows-forms4.0-cil libmono-sqlite4.0-cil xvfb xauth sqlite3 gcc fonts-liberation"
 if ! dpkg -s $packages >/dev/null 2>&1; then
   apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $packages >/dev/null || exit 1
 fi
