@@ -1,7 +1,8 @@
 // Stand-in for System.Data.SqlServerCe (SQL Server Compact), handing on to SQLite through
 // Mono.Data.Sqlite. The database file named by "Data Source" may be a path or a file: URI; the
-// password is not passed on, since the system's SQLite has no encryption. Only the members that
-// the program calls are here.
+// password is not passed on, since the system's SQLite has no encryption. The journal is SQLite's
+// WAL, so that, as in SQL Server Compact, one connection writes while another holds a reader open.
+// Only the members that the program calls are here.
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -19,7 +20,7 @@ namespace System.Data.SqlServerCe
             var builder = new Common.DbConnectionStringBuilder { ConnectionString = connectionString };
             string path = (string)builder["Data Source"];
             if (path.StartsWith("file:", StringComparison.OrdinalIgnoreCase)) path = "/" + Uri.UnescapeDataString(path.Substring(5)).TrimStart('/');
-            Sqlite = new SqliteConnection("Data Source=" + path + ";Version=3");
+            Sqlite = new SqliteConnection("Data Source=" + path + ";Version=3;Journal Mode=Wal");
         }
 
         public ConnectionState State { get { return Sqlite.State; } }
