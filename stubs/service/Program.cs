@@ -30,7 +30,10 @@ class Program
             try
             {
                 data = XElement.Load(dataFile);
-                answer = Answer(context.Request.QueryString, context.Request.Url.Query).ToString();
+                // A repeated parameter takes its last value, as PHP, which the company's service runs on, reads it.
+                var query = new System.Collections.Specialized.NameValueCollection();
+                foreach (string key in context.Request.QueryString) query[key] = context.Request.QueryString.GetValues(key).Last();
+                answer = Answer(query, context.Request.Url.Query).ToString();
             }
             catch (Exception ex)
             {

@@ -108,6 +108,11 @@ Public Class ReportTests
                          Assert.Equal(0, Terminal.Query("select * from bandeja_salida where id in (1, 3)").Rows.Count)
                          Assert.Contains(Terminal.ListTexts(bandeja), Function(t) t.StartsWith("[5] FIN_PETICION_ACTUALIZACION "))
                          Assert.Contains(Terminal.ListTexts(bandeja), Function(t) t.StartsWith("[6] inicio_app "))
+
+                         ' The pending row's notice names two ids, the deleted row's and its own; it is sent and marked sent once.
+                         frmRutas.GetInstance.tmrTickerEnvio.Interval = 1000
+                         Terminal.PumpUntil(Function() Terminal.Query("select * from bandeja_salida where enviado=0").Rows.Count = 0)
+                         Assert.Single(File.ReadAllLines(Terminal.ServiceLog), Function(l) l.Contains("&borrado=1&pendiente=1&"))
                      End Sub)
     End Sub
 
