@@ -90,21 +90,29 @@ namespace BribeRia.SenseSDK
         {
             item.Index = items.Count;
             items.Add(item);
-            var row = new Button
+            Control row;
+            if (item.IsDivider)
+                // A divider's text stays on one line, in a smaller font where it is wider than the row.
+                row = new SenseHeaderControl { Height = 22, BackColor = Color.FromArgb(90, 90, 110), ForeColor = Color.White, Font = new Font(Font.FontFamily, 8f, FontStyle.Bold) };
+            else
             {
-                Text = item.DisplayText,
-                Dock = DockStyle.Top,
-                Height = item.IsDivider ? 22 : 30,
-                TextAlign = ContentAlignment.MiddleLeft,
-                FlatStyle = FlatStyle.Flat,
-                TabStop = false,
-                BackColor = item.IsDivider ? Color.FromArgb(90, 90, 110) : BackColor,
-                ForeColor = item.IsDivider ? Color.White : Color.Black,
-                Font = item.IsDivider ? new Font(Font.FontFamily, 8f, FontStyle.Bold) : new Font(Font.FontFamily, 9f),
-            };
-            row.FlatAppearance.BorderSize = item.ShowSeparator ? 1 : 0;
-            row.FlatAppearance.BorderColor = Color.Silver;
-            if (!item.IsDivider) row.Click += (s, e) => item.RaiseClick();
+                var button = new Button
+                {
+                    Height = 30,
+                    TextAlign = ContentAlignment.MiddleLeft,
+                    FlatStyle = FlatStyle.Flat,
+                    TabStop = false,
+                    BackColor = BackColor,
+                    ForeColor = Color.Black,
+                    Font = new Font(Font.FontFamily, 9f),
+                };
+                button.FlatAppearance.BorderSize = item.ShowSeparator ? 1 : 0;
+                button.FlatAppearance.BorderColor = Color.Silver;
+                button.Click += (s, e) => item.RaiseClick();
+                row = button;
+            }
+            row.Text = item.DisplayText;
+            row.Dock = DockStyle.Top;
             Controls.Add(row);
             row.BringToFront();
         }
