@@ -75,7 +75,7 @@ namespace imeiWindowsMobileDLL
 
             int retCode = NativeTapi.lineInitializeEx(out hLineApp, IntPtr.Zero, IntPtr.Zero, null, out numDevs, ref dwVersion, ref lpLineInitializeExParams);
             // Any non-zero TAPI result leaves every property null; the early returns after this
-            // point skip lineClose and lineShutdown, so the handles opened so far stay open.
+            // point close the line and shut down the application handle opened so far.
             if (retCode != 0) return;
 
             int dwAPILowVersion = 0x10004; // 1.4 
@@ -87,6 +87,7 @@ namespace imeiWindowsMobileDLL
             int retVal = NativeTapi.lineNegotiateAPIVersion(hLineApp, 0, dwAPILowVersion, dwAPIHighVersion, out dwVersion, out lpExtensionID);
             if (retVal != 0)
             {
+                NativeTapi.lineShutdown(hLineApp);
                 return;
             }
 
@@ -95,7 +96,11 @@ namespace imeiWindowsMobileDLL
             // Use DEVICE_ID (0), Privilege = LINECALLPRIVILEGE_MONITOR (0x00000002), MediaMode = LINEMEDIAMODE_INTERACTIVEVOICE (0x00000004).
             retCode = NativeTapi.lineOpen(hLineApp, 0, out hLine, dwVersion, 0, IntPtr.Zero, 0x00000002, 0x00000004, IntPtr.Zero);
 
-            if (retCode != 0) return;
+            if (retCode != 0)
+            {
+                NativeTapi.lineShutdown(hLineApp);
+                return;
+            }
 
 
 
@@ -110,9 +115,15 @@ namespace imeiWindowsMobileDLL
                 bytes[i] = byteSize[i];
             }
 
-            // The result of this sizing call is not checked; the second call's return code is the
-            // one that decides whether parsing goes ahead.
+            // When this sizing call fails, dwNeededSize stays 0 and there is nothing to size the
+            // second call by, so both handles are released and every property stays null.
             retVal = NativeTapi.lineGetGeneralInfo(hLine, bytes);
+            if (retVal != 0)
+            {
+                NativeTapi.lineClose(hLine);
+                NativeTapi.lineShutdown(hLineApp);
+                return;
+            }
 
 
             // Offset 4 is dwNeededSize in the header the first call filled in; the second call is
@@ -128,7 +139,12 @@ namespace imeiWindowsMobileDLL
 
             retVal = NativeTapi.lineGetGeneralInfo(hLine, bytes);
 
-            if (retVal != 0) return;
+            if (retVal != 0)
+            {
+                NativeTapi.lineClose(hLine);
+                NativeTapi.lineShutdown(hLineApp);
+                return;
+            }
 
             int stringSize;
             int stringOffset;
