@@ -23,6 +23,8 @@ Public Class frmBandejaSalida
     Private Shared _ObjSingleton As frmBandejaSalida = Nothing
     Private Shared _Mutex As Threading.Mutex = Nothing
     Private Sub frmBandejaSalida_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
+        ' A closed form reloads nothing more, so its timer stops with it.
+        If Not (tmrTickerEnvioBandeja Is Nothing) Then tmrTickerEnvioBandeja.Enabled = False
         senseListCtrl = Nothing
     End Sub
 
@@ -49,6 +51,8 @@ Public Class frmBandejaSalida
 
         'recuperamos los datos guardados en la apliacion para mostrarloslos al comercial
 
+        ' The timer of the previous load is released before its replacement starts.
+        If Not (tmrTickerEnvioBandeja Is Nothing) Then tmrTickerEnvioBandeja.Dispose()
         tmrTickerEnvioBandeja = New Timer
 
         ' The interval is in milliseconds and intervaloEnvio is in seconds, e.g. 30 gives 30000.
@@ -75,7 +79,8 @@ Public Class frmBandejaSalida
 
         End Try
 
-        dt_bandeja_salida_pendientes = dsBandeja.Tables("envios_pendientes")
+        ' A failed query leaves no table, and the list is then built from an empty one.
+        dt_bandeja_salida_pendientes = If(dsBandeja.Tables("envios_pendientes"), New DataTable)
 
 
         Try
@@ -96,7 +101,7 @@ Public Class frmBandejaSalida
             cn = Nothing
         End If
 
-        dt_bandeja_salida_hechos = dsBandeja.Tables("envios_hechos")
+        dt_bandeja_salida_hechos = If(dsBandeja.Tables("envios_hechos"), New DataTable)
 
         dsBandeja = Nothing
 

@@ -21,7 +21,8 @@ Public Class frmImprimir
         Dim strPrinterName As String = "PR2Bt_37COL"
         Try
             ' Open must succeed before any Write. If this or any later call throws, control jumps
-            ' to the Catch. The rest of the page, including FormFeed and Close, is then not sent.
+            ' to the Catch. The rest of the page, including FormFeed, is then not sent, and the
+            ' Catch closes the printer.
             lp = New LinePrinter(strPrinterName)
             lp.Open()
             Dim bExist As Boolean = False
@@ -148,6 +149,12 @@ Public Class frmImprimir
             lp.Close()
 
         Catch ex As Exception
+            ' The printer is released and the driver told, so the print can be tried again.
+            Try
+                lp.Close()
+            Catch ex2 As Exception
+            End Try
+            BribeRia.SenseSDK.DrawingCE.SenseAPIs.SenseMessageBox.Show("Ha ocurrido un error al intentar imprimir el comprobante. Antes de volver a imprimir el comprobante asegurese de tener la impresora encendida y conectada.", "Error de impresión", BribeRia.SenseSDK.SenseMessageBoxButtons.OK)
         End Try
 
     End Sub
@@ -713,7 +720,12 @@ Public Class frmImprimir
 
 
         Catch ex As Exception
-
+            ' The printer is released and the driver told, so the print can be tried again.
+            Try
+                lp.Close()
+            Catch ex2 As Exception
+            End Try
+            BribeRia.SenseSDK.DrawingCE.SenseAPIs.SenseMessageBox.Show("Ha ocurrido un error al intentar imprimir el informe. Antes de volver a imprimir el informe asegurese de tener la impresora encendida y conectada.", "Error de impresión", BribeRia.SenseSDK.SenseMessageBoxButtons.OK)
         End Try
     End Sub
 

@@ -52,6 +52,7 @@ Public Partial Class frmInformeRuta
 
                     _Mutex.ReleaseMutex()
                     If Not _Mutex Is Nothing Then
+                        _Mutex.Close()
                         _Mutex = Nothing
                     End If
                 End If
@@ -184,7 +185,8 @@ Public Partial Class frmInformeRuta
         Finally
         End Try
 
-        dtInformeRuta = dsInformeRuta.Tables("trabajo_diario")
+        ' A failed query leaves no table; an empty one then shows the "Sin datos" item.
+        dtInformeRuta = If(dsInformeRuta.Tables("trabajo_diario"), New DataTable)
 
         ' The items are added between BeginUpdate and EndUpdate so the list redraws once at the
         ' end.
@@ -331,20 +333,20 @@ Public Partial Class frmInformeRuta
                 rdr = cm.ExecuteReader()
                 cm = Nothing
                 ' Only the first matching inicios_sesion row is read. With no row, every field
-                ' stays empty and printing still goes ahead.
+                ' stays empty and printing still goes ahead; a NULL column prints empty.
                 If rdr.Read() Then
-                    producto = rdr.Item("producto_trasportado")
-                    nombre_comprador = rdr.Item("nombre_comprador")
-                    direccion_comprador = rdr.Item("direccion_comprador")
-                    cp_comprador = rdr.Item("cp_comprador")
-                    poblacion_comprador = rdr.Item("localidad_comprador")
-                    provincia_comprador = rdr.Item("provincia_comprador")
-                    cif_comprador = rdr.Item("cif_comprador")
-                    numero_comprador = rdr.Item("registro_comprador")
-                    nombre_conductor = rdr.Item("nombre_conductor")
-                    dni_conductor = rdr.Item("dni_conductor")
-                    matricula_camion = rdr.Item("matricula_camion")
-                    matricula_remolque = rdr.Item("remolque_camion")
+                    producto = rdr.Item("producto_trasportado").ToString()
+                    nombre_comprador = rdr.Item("nombre_comprador").ToString()
+                    direccion_comprador = rdr.Item("direccion_comprador").ToString()
+                    cp_comprador = rdr.Item("cp_comprador").ToString()
+                    poblacion_comprador = rdr.Item("localidad_comprador").ToString()
+                    provincia_comprador = rdr.Item("provincia_comprador").ToString()
+                    cif_comprador = rdr.Item("cif_comprador").ToString()
+                    numero_comprador = rdr.Item("registro_comprador").ToString()
+                    nombre_conductor = rdr.Item("nombre_conductor").ToString()
+                    dni_conductor = rdr.Item("dni_conductor").ToString()
+                    matricula_camion = rdr.Item("matricula_camion").ToString()
+                    matricula_remolque = rdr.Item("remolque_camion").ToString()
                 End If
                 If Not (rdr Is Nothing) Then
                     If Not (rdr.IsClosed) Then

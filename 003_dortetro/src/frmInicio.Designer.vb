@@ -94,7 +94,7 @@ Partial Class frmInicio
         Me.txtPass.MaxLength = 32767
         Me.txtPass.Multiline = False
         Me.txtPass.Name = "txtPass"
-        Me.txtPass.PasswordChar = Global.Microsoft.VisualBasic.ChrW(0)
+        Me.txtPass.PasswordChar = Global.Microsoft.VisualBasic.ChrW(42)
         Me.txtPass.ReadOnly = False
         Me.txtPass.ScrollBars = System.Windows.Forms.ScrollBars.None
         Me.txtPass.Size = New System.Drawing.Size(223, 26)

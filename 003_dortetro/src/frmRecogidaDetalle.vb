@@ -247,7 +247,8 @@ Public Class frmRecogidaDetalle
             daRecogidaDetalle = Nothing
         Catch ex As Exception
         End Try
-        dtRecogidaDetalle = dsRecogidasDetalle.Tables("recogidas")
+        ' A failed query leaves no table; an empty one then shows "Sin datos de la recogida.".
+        dtRecogidaDetalle = If(dsRecogidasDetalle.Tables("recogidas"), New DataTable)
         n_recogidas = dtRecogidaDetalle.Rows.Count
 
         Try
@@ -291,6 +292,7 @@ Public Class frmRecogidaDetalle
                 cbSimogan.Visible = True
                 Me.BackColor = SenseColors.List_Background
                 Dim i As Integer
+                cbSimogan.Items.Clear()
                 For i = 0 To dtRecogidaDetalle.Rows.Count - 1
                     cbSimogan.Items.Add(New BribeRia.SenseSDK.SenseComboControl.Item(CStr(dtRecogidaDetalle.Rows(i).Item("simogan")), dtRecogidaDetalle.Rows(i).Item("simogan")))
                 Next i
@@ -359,8 +361,10 @@ Public Class frmRecogidaDetalle
                 End If
             End If
 
-            ' A stored "1" means a sample was taken; this is the same value written at save time.
+            ' A stored "1" means a sample was taken and "0" that none was; these are the values
+            ' written at save time. A pickup never saved keeps the box checked.
             If dtRecogidaDetalle.Rows(0).Item("muestra") = "1" Then chkMuestra.CheckState = CheckState.Checked
+            If dtRecogidaDetalle.Rows(0).Item("muestra") = "0" Then chkMuestra.CheckState = CheckState.Unchecked
             id_incidencia = CStr(dtRecogidaDetalle.Rows(0).Item("id_incidencia"))
             Dim i_col As Integer = 0
             '*** CARGAMOS EN EL COMBO DE SELECCION DE incidencias ***
@@ -788,11 +792,11 @@ Public Class frmRecogidaDetalle
                         dataReader = cm.ExecuteReader()
                         cm = Nothing
                         dataReader.Read()
-                        nombre_comprador = CStr(dataReader("nombre_comprador"))
-                        cif_comprador = CStr(dataReader("cif_comprador"))
-                        registro_comprador = CStr(dataReader("registro_comprador"))
-                        matricula_camion_imprimir = CStr(dataReader("matricula_camion"))
-                        remolque_camion = CStr(dataReader("remolque_camion"))
+                        nombre_comprador = dataReader("nombre_comprador").ToString()
+                        cif_comprador = dataReader("cif_comprador").ToString()
+                        registro_comprador = dataReader("registro_comprador").ToString()
+                        matricula_camion_imprimir = dataReader("matricula_camion").ToString()
+                        remolque_camion = dataReader("remolque_camion").ToString()
                         If dataReader IsNot Nothing Then
                             If Not dataReader.IsClosed Then
                                 dataReader.Close()
@@ -1099,7 +1103,7 @@ Public Class frmRecogidaDetalle
                 cn = Nothing
             End If
         End Try
-        dtRecogidasPendientes = dsRecogidasDetalle.Tables("recogidas_pendientes")
+        dtRecogidasPendientes = If(dsRecogidasDetalle.Tables("recogidas_pendientes"), New DataTable)
         ' With nothing pending, the user goes back to the route list; otherwise to the pickup
         ' list. Either way this form is hidden, not closed, so the same instance is reused.
         If dtRecogidasPendientes.Rows.Count = 0 Then

@@ -118,7 +118,8 @@ Public Class frmRecogidas
                 End If
 
             Catch ex As System.Exception
-
+                ' The form's own error goes on to the caller; there is no instance to return.
+                Throw
             End Try
 
             'Siempre traigo el formulario que este al frente.
@@ -258,7 +259,8 @@ Public Class frmRecogidas
         Catch ex As Exception
 
         End Try
-        dtRecogidasPendientes = dsRecogidas.Tables("recogidas_pendientes")
+        ' A failed query leaves no table, and the list is then built from an empty one.
+        dtRecogidasPendientes = If(dsRecogidas.Tables("recogidas_pendientes"), New DataTable)
         Try
             'Recogidas Realizadas
             Me.sql = "select recogidas.id, ganaderos.codigo, ganaderos.nombre, recogidas.estado, recogidas.simogan from recogidas inner join ganaderos on recogidas.codigo_ganadero=ganaderos.codigo where recogidas.codigo_ruta=@codigo_ruta1 and ganaderos.codigo_ruta = @codigo_ruta2 and recogidas.estado <> '0' order by orden asc"
@@ -283,7 +285,7 @@ Public Class frmRecogidas
         End Try
 
         'cargamos las recogidas realizadas.
-        dtRecogidasHechas = dsRecogidas.Tables("recogidas_hechas")
+        dtRecogidasHechas = If(dsRecogidas.Tables("recogidas_hechas"), New DataTable)
 
         ' Only the DataSet reference is dropped. The two tables stay referenced by the fields the
         ' click handlers read from.
@@ -712,14 +714,14 @@ Public Class frmRecogidas
             myReader = cm.ExecuteReader
             cm = Nothing
 
-            ' The result of Read is ignored. With no matching row, or with a NULL column, the
-            ' field reads throw and the catch leaves all five values empty.
+            ' The result of Read is ignored. With no matching row the field reads throw and the
+            ' catch leaves all five values empty; a NULL column reads as empty.
             myReader.Read()
-            nombre_comprador = myReader("nombre_comprador")
-            cif_comprador = myReader("cif_comprador")
-            registro_comprador = myReader("registro_comprador")
-            matricula_camion = myReader("matricula_camion")
-            remolque_camion = myReader("remolque_camion")
+            nombre_comprador = myReader("nombre_comprador").ToString()
+            cif_comprador = myReader("cif_comprador").ToString()
+            registro_comprador = myReader("registro_comprador").ToString()
+            matricula_camion = myReader("matricula_camion").ToString()
+            remolque_camion = myReader("remolque_camion").ToString()
 
             If Not myReader Is Nothing Then
                 If Not myReader.IsClosed Then myReader.Close()
@@ -777,7 +779,7 @@ Public Class frmRecogidas
         Catch ex As Exception
         End Try
 
-        dtRecogidas = dsRecogidas.Tables("recogidas")
+        dtRecogidas = If(dsRecogidas.Tables("recogidas"), New DataTable)
 
         dsRecogidas = Nothing
 

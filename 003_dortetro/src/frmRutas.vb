@@ -181,7 +181,8 @@ Public Class frmRutas
             End If
         End Try
 
-        dtRutas = dsRutas.Tables("rutas")
+        ' A failed query leaves no table, and the list is then built from an empty one.
+        dtRutas = If(dsRutas.Tables("rutas"), New DataTable)
         dsRutas = Nothing
 
         Me.senseListCtrl.Clear()
@@ -374,8 +375,7 @@ Public Class frmRutas
 
 
                 ' The connection is closed before sending because the response callback opens its
-                ' own on the shared cn field. The semaphore stays at activo=1 until the callback
-                ' releases it.
+                ' own. The semaphore stays at activo=1 until the callback releases it.
                 If Not datos_envio = "" Then
                     If Not cm Is Nothing Then
                         cm = Nothing
@@ -441,6 +441,9 @@ Public Class frmRutas
     ''' through Me.Invoke. The Boolean argument only selects this overload.
     ''' </summary>
     Private Sub tmrTickerEnvioAuxiliar(ByVal envio_asincrono As Boolean)
+        ' This runs off the UI thread, so it keeps its own connection, command and SQL text
+        ' instead of the form's, which a tick on the UI thread may be using at the same time.
+        Dim cn As SqlCeConnection, cm As SqlCeCommand, sql As String
         'Abrimos la conexion a la BBDD
         cn = New SqlCeConnection(Variables.connectionString)
         Dim estado_semaforo_en_bbdd As Integer = -1
@@ -613,9 +616,12 @@ Public Class frmRutas
     ''' that text is not reported.
     ''' </summary>
     Private Sub respCallbackEnvioBandejaSalida(ByVal asynchronousResult As System.IAsyncResult)
+        ' Off the UI thread, like tmrTickerEnvioAuxiliar(True): its own connection, command and SQL.
+        Dim cn As SqlCeConnection = Nothing, cm As SqlCeCommand = Nothing, sql As String
+        Dim response As System.Net.HttpWebResponse = Nothing
         Try
             Dim request As System.Net.HttpWebRequest = asynchronousResult.AsyncState
-            Dim response As System.Net.HttpWebResponse = request.EndGetResponse(asynchronousResult)
+            response = request.EndGetResponse(asynchronousResult)
             Dim stream As System.IO.Stream = response.GetResponseStream()
             Dim reader As New System.IO.StreamReader(stream)
             Dim respuesta As String = reader.ReadToEnd()
@@ -628,8 +634,8 @@ Public Class frmRutas
             ' semaphore set, so sending resumes only once it goes stale.
             Dim datoEnvioRespuesta As String = nodo.InnerText
             'Abrimos la conexion a la base de datos
-            If Me.cn Is Nothing Then cn = New SqlCeConnection(Variables.connectionString)
-            If Not Me.cn.State = ConnectionState.Open Then Me.cn.Open()
+            If cn Is Nothing Then cn = New SqlCeConnection(Variables.connectionString)
+            If Not cn.State = ConnectionState.Open Then cn.Open()
             cm = New SqlCeCommand
             cm.Connection = cn
             If Not datoEnvioRespuesta = "KO" Then
@@ -733,6 +739,8 @@ Public Class frmRutas
             End If
         Catch ex As System.Exception
             tmrTickerEnvio.Enabled = True
+            ' An answer that can't be read leaves the response open; closing it frees its connection.
+            If Not response Is Nothing Then response.Close()
             'Si existiera algun error nos apuntamos que hay que reenviar la recogida
             If Not daEnvios Is Nothing Then
                 daEnvios = Nothing

@@ -37,9 +37,9 @@ Public Class funciones
     Public Function enviarDatos(ByVal peticion As String) As System.Xml.XmlDocument
 
         Dim xmlRespuesta As New XmlDocument
+        Dim webResponse As HttpWebResponse = Nothing
 
         Try
-            Dim webResponse As HttpWebResponse
             Dim Url As String = Variables.serviceUrl & peticion & "&fecha_envio=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss") & "&v=1.4.0"
 
             Dim solicitudWeb As WebRequest = WebRequest.Create(Url)
@@ -78,6 +78,8 @@ Public Class funciones
             webResponse.Close()
 
         Catch EX As Exception
+            ' An answer that can't be read leaves the response open; closing it frees its connection.
+            If Not webResponse Is Nothing Then webResponse.Close()
             Dim respuesta As String = "<?xml version=""1.0"" encoding=""utf-8""?><datos><respuesta>KO</respuesta><mensaje>" & EX.Message & "</mensaje></datos>"
             xmlRespuesta.LoadXml(respuesta)
         End Try
@@ -91,6 +93,8 @@ Public Class funciones
 
         Dim cargar As Boolean
         cargar = False
+        ' Set when one of the downloaded statements fails, so a partial reload is not reported as done.
+        Dim sql_fallida As Boolean = False
 
         cn = New SqlCeConnection(Variables.connectionString)
 
@@ -193,7 +197,7 @@ Public Class funciones
                                 cm.ExecuteNonQuery()
 
                             Catch ex As Exception
-
+                                sql_fallida = True
                             End Try
                         End If
                     Next
@@ -247,7 +251,7 @@ Public Class funciones
             & "&fecha_dispositivo=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
             Dim vbs_inicio As Boolean = guardar_bandeja_salida(peticion_inicio)
 
-            Return vbs_inicio
+            Return vbs_inicio And Not sql_fallida
 
         Catch ex As Exception
             If Not cm Is Nothing Then
@@ -588,6 +592,12 @@ Public Class funciones
                 guardar = resetear_recogidas()
 
             Catch ex As Exception
+                If Not cn Is Nothing Then
+                    If (cn.State <> ConnectionState.Closed) Then
+                        cn.Close()
+                    End If
+                    cn = Nothing
+                End If
             End Try
 
         Catch ex As Exception

@@ -202,6 +202,11 @@ Public Class funcionesImprimir
 
             Return True
         Catch ex As Exception
+            ' The printer opened for this receipt is released, so the next print can open it.
+            Try
+                lp.Close()
+            Catch ex2 As Exception
+            End Try
             Return False
         End Try
 
@@ -873,6 +878,11 @@ Public Class funcionesImprimir
 
             Return True
         Catch ex As Exception
+            ' The printer opened for this receipt is released, so the next print can open it.
+            Try
+                lp.Close()
+            Catch ex2 As Exception
+            End Try
             Return False
         End Try
 

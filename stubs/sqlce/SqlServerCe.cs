@@ -86,7 +86,10 @@ namespace System.Data.SqlServerCe
 
         public SqlCeCommand SelectCommand { get; set; }
 
-        /// <summary>Adds the rows of SelectCommand to the named table, opening and closing the connection when it was closed.</summary>
+        /// <summary>
+        /// Adds the rows of SelectCommand to the named table, opening and closing the connection when
+        /// it was closed. The table is added once the query runs, so a query that fails adds none.
+        /// </summary>
         public int Fill(DataSet dataSet, string srcTable)
         {
             var connection = SelectCommand.Connection;
@@ -94,11 +97,11 @@ namespace System.Data.SqlServerCe
             if (wasClosed) connection.Open();
             try
             {
-                var table = dataSet.Tables[srcTable] ?? dataSet.Tables.Add(srcTable);
                 int count = 0;
                 using (var command = SelectCommand.ToSqlite())
                 using (var reader = command.ExecuteReader())
                 {
+                    var table = dataSet.Tables[srcTable] ?? dataSet.Tables.Add(srcTable);
                     for (int i = 0; i < reader.FieldCount; i++)
                         if (!table.Columns.Contains(reader.GetName(i))) table.Columns.Add(reader.GetName(i), typeof(object));
                     while (reader.Read())

@@ -14,6 +14,7 @@ Public Class LoginTests
                          Assert.Contains("&imei=352000000000001&", CStr(Terminal.Outbox("inicio_app").Single()("variables")))
                          Assert.Equal(Url, serviceUrl)
                          Assert.Equal(CN50KeyboardPlane.KeyBoardPlanes.SP1, CN50KeyboardPlane.GetCurrentPlane())
+                         Assert.Equal("*"c, Terminal.Find(Of TextBox)(inicio, "txtPass").PasswordChar)
                      End Sub)
     End Sub
 

@@ -39,6 +39,14 @@ Public Class PickupTests
                          Terminal.Tap(recogidas, "[5001] GANADERIA CASA VELLA")
                          Assert.Equal("1250.5", detalle.txtLitros.Text)
                          Assert.True(detalle.chkDeposito3.Checked)
+                         Assert.True(detalle.chkMuestra.Checked)
+
+                         ' Saved again without a sample, it opens with the box unticked.
+                         detalle.chkMuestra.Checked = False
+                         detalle.btnGuardar.PerformClick()
+                         Assert.Equal("0", Terminal.Query("select muestra from recogidas where codigo_ganadero='5001'").Rows(0)(0))
+                         Terminal.Tap(recogidas, "[5001] GANADERIA CASA VELLA")
+                         Assert.False(detalle.chkMuestra.Checked)
                      End Sub)
     End Sub
 

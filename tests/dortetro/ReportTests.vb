@@ -70,6 +70,8 @@ Public Class ReportTests
                          Assert.EndsWith("] DESCARGA [9] (3000 lts.)", texts(3))
                          Assert.Equal({"---Total Recogidas: 1250,5 lts", "---Total Trasvases: 3000 lts", "---TOTAL: -1749,5 lts"}, texts.Skip(5))
 
+                         ' A session with no trailer plate still prints the buyer and the driver.
+                         Terminal.Execute("update inicios_sesion set remolque_camion=NULL")
                          Terminal.Menu(informe, "Imprimir")
 
                          Dim report As String = Terminal.Printed()
@@ -78,7 +80,13 @@ Public Class ReportTests
                          Assert.Contains(" LITROS:1250,5   TEMP(oC).:4,2   MUESTRA:S", report)
                          Assert.Contains("------------------- DESCARGA -------------------", report)
                          Assert.Contains("---------- TOTAL LITROS: -1749,5 LTS.", report)
+                         Assert.Contains("COMPRADOR: LACTEOS MODELO, S.L.", report)
                          Assert.Contains("[JUAN PEREZ GOMEZ 00000000T]", report)
+
+                         ' A database it can't read gives a report with no data.
+                         Terminal.Execute("drop table trasvase")
+                         Terminal.Menu(recogidas, "Imprimir Ruta Día")
+                         Assert.Equal("Sin datos desde última descarga.", Terminal.ListTexts(informe).Last())
                      End Sub)
     End Sub
 
@@ -123,15 +131,27 @@ Public Class ReportTests
                          intervaloEnvio = 1
                          Terminal.Menu(frmRutas.GetInstance, "Envios de Datos")
                          Dim bandeja As frmBandejaSalida = frmBandejaSalida.GetInstance
+                         Dim firstTimer As Timer = bandeja.tmrTickerEnvioBandeja
 
                          Call New funciones().guardar_bandeja_salida("?accion=prueba&imei=352000000000001")
                          Terminal.PumpUntil(Function() Terminal.ListTexts(bandeja).Any(Function(t) t.StartsWith("[5] PRUEBA")))
+                         Assert.False(firstTimer.Enabled)
 
                          frmRutas.GetInstance.tmrTickerEnvio.Enabled = False
                          Terminal.Execute("update semaforo set activo=1, fecha='" & DateTime.Now & "'")
                          Terminal.Menu(bandeja, "Reiniciar Envio de Datos")
                          Assert.True(frmRutas.GetInstance.tmrTickerEnvio.Enabled)
                          Assert.Equal(0L, Terminal.Query("select activo from semaforo").Rows(0)(0))
+
+                         ' A database it can't read gives an empty outbox screen.
+                         Terminal.Execute("drop table bandeja_salida")
+                         Terminal.Menu(frmRutas.GetInstance, "Envios de Datos")
+                         Assert.Equal("No hay envios guardados.", Terminal.ListTexts(bandeja).Last())
+
+                         ' Closed directly, the screen stops refreshing.
+                         bandeja.Close()
+                         Dim until As DateTime = DateTime.Now.AddSeconds(2.5)
+                         Terminal.PumpUntil(Function() DateTime.Now > until)
                      End Sub)
     End Sub
 
