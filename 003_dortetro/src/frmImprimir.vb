@@ -766,7 +766,12 @@ Public Class frmImprimir
 
 
         Catch ex As Exception
-
+            ' The printer is released and the driver told, so the print can be tried again.
+            Try
+                lp.Close()
+            Catch ex2 As Exception
+            End Try
+            BribeRia.SenseSDK.DrawingCE.SenseAPIs.SenseMessageBox.Show("Ha ocurrido un error al intentar imprimir. Antes de volver a imprimir asegurese de tener la impresora encendida y conectada.", "Error de impresión", BribeRia.SenseSDK.SenseMessageBoxButtons.OK)
         End Try
     End Sub
 

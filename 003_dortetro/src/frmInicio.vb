@@ -317,6 +317,12 @@ Public Class frmInicio
                     If con.State <> ConnectionState.Closed Then con.Close()
                     con = Nothing
                 End If
+                ' The driver is told and can try again.
+                Cursor.Current = Cursors.Default
+                txtLogin.Enabled = True
+                txtPass.Enabled = True
+                btnEntrar.Enabled = True
+                BribeRia.SenseSDK.DrawingCE.SenseAPIs.SenseMessageBox.Show("En estos momentos no se puede acceder a la aplicación.", "Información", BribeRia.SenseSDK.SenseMessageBoxButtons.OK)
             End Try
         End If
 
@@ -331,7 +337,7 @@ Public Class frmInicio
         Dim actualizar As String = "0"
 
         'Hacemos la llamada al webservice
-        cad = "?accion=login" + "&imei=" + imei + "&login=" + login + "&clave=" + pass
+        cad = "?accion=login" + "&imei=" + imei + "&login=" + Uri.EscapeDataString(login) + "&clave=" + pass
         xmlRespuesta = New System.Xml.XmlDocument
         Try
             xmlRespuesta = enviarDatos(cad)
@@ -439,6 +445,7 @@ Public Class frmInicio
             Catch ex As Exception
             End Try
             If psi IsNot Nothing Then psi = Nothing
+            myProcess.Dispose()
             If myProcess IsNot Nothing Then myProcess = Nothing
 
         Else
@@ -460,6 +467,7 @@ Public Class frmInicio
                 Catch ex As Exception
                 End Try
                 If psi IsNot Nothing Then psi = Nothing
+                myProcess.Dispose()
                 If myProcess IsNot Nothing Then myProcess = Nothing
             End If
 
@@ -479,7 +487,7 @@ Public Class frmInicio
         Dim sResponse As Object
         Dim xmlString As String = String.Empty
         Dim cad As String
-        cad = "?accion=check_actualizacion&imei=" + imei + "&login=" + login + "&clave=" + pass + "&fecha_dispositivo=" + DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
+        cad = "?accion=check_actualizacion&imei=" + imei + "&login=" + Uri.EscapeDataString(login) + "&clave=" + pass + "&fecha_dispositivo=" + DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
         Dim objFunc As funciones
         objFunc = New funciones()
         Dim imei_elemento_bandeja As String = objFunc.guardar_bandeja_salida(cad)
@@ -503,6 +511,7 @@ Public Class frmInicio
         Catch ex As Exception
         End Try
         If psi IsNot Nothing Then psi = Nothing
+        myProcess.Dispose()
         If myProcess IsNot Nothing Then myProcess = Nothing
 
 
@@ -533,6 +542,8 @@ Public Class frmInicio
             objStream.Close()
             objResponse.Close()
         Catch ex As Exception
+            ' An answer that can't be read leaves the response open; closing it frees its connection.
+            If objResponse IsNot Nothing Then objResponse.Close()
             'hacemos el xml de manera manual
             xml = "<?xml version=""1.0"" encoding=""utf-8""?>" + _
                 "<datos>" + _

@@ -277,6 +277,8 @@ Public Class frmRutas
 
 
     Private Sub frmRutas_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
+        ' A closed form sends no more; a new instance starts its own timer on Load.
+        tmrTickerEnvio.Enabled = False
         Me.senseListCtrl.Dispose()
     End Sub
 
