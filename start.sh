@@ -8,5 +8,5 @@ mono stubs/service/bin/Debug/net48/service.exe "$port" stubs/service/datos.xml "
 trap 'kill $!' EXIT
 export DORTETRO_URL=http://127.0.0.1:$port/mobile/act.v3.php DORTETRO_URL_BACKUP=http://127.0.0.1:$port/backup/act.v3.php
 export DEVICE_MANUFACTURER=${DEVICE_MANUFACTURER-Intermec} DEVICE_MODEL=${DEVICE_MODEL-CN50} DEVICE_SERIAL_NUMBER=${DEVICE_SERIAL_NUMBER-352000000000001}
-cd 003_dortetro/src/bin/Debug/net48
+cd dortetro/src/bin/Debug/net48
 if [ -n "${DISPLAY:-}" ]; then mono dortetro.exe; else xvfb-run -a -s "-screen 0 480x640x24" mono dortetro.exe; fi
