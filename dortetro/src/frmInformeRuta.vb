@@ -121,8 +121,8 @@ Public Partial Class frmInformeRuta
         Dim totalRecogidas As Double = 0
         Dim totalTrasvases As Double = 0
 
-        If CN50KeyboardPlane.GetCurrentPlane <> 0 Then
-            CN50KeyboardPlane.KeyBoardPlane = 0
+        If CN50KeyboardPlane.GetCurrentPlane <> CN50KeyboardPlane.KeyBoardPlanes.Normal Then
+            CN50KeyboardPlane.KeyBoardPlane = CN50KeyboardPlane.KeyBoardPlanes.Normal
         End If
         ' The list is cleared first, so calling cargar_informe again rebuilds it instead of
         ' appending to it.
@@ -133,7 +133,7 @@ Public Partial Class frmInformeRuta
         numero_espacios = longitud_nombre + longitud_codigo
         ' The header is padded to 37 columns. With a 10-character driver name and plate "1234ABC"
         ' (7 + 2 brackets = 9), the second argument to poner_espacios is 37 - 19 - 1 = 17.
-        matricula = Variables.nombre_conductor + f.poner_espacios(0, 37 - numero_espacios - 1) + "[" + Variables.matricula_camion + "]"
+        matricula = Variables.nombre_conductor + f.poner_espacios(0, len_cabecera - numero_espacios - 1) + "[" + Variables.matricula_camion + "]"
         senseListCtrl.AddItem(New SensePanelDividerItem("Divider01", matricula))
         cn = New SqlCeConnection(Variables.connectionString)
         dsInformeRuta = New DataSet
@@ -224,7 +224,7 @@ Public Partial Class frmInformeRuta
                             ' columns.
                             longitud_litros = (dtInformeRuta.Rows(i)("litros").ToString().Replace(".", ",").Length) + 8 'Se le suma 8 por el espacio entre el final del nombre y el inicio de los litros,
                             'el espacio, la cadena "lts" y el punto final.
-                            longitud_total = 37 - (longitud_codigo + longitud_litros)
+                            longitud_total = len_cabecera - (longitud_codigo + longitud_litros)
                             ' A name of 19 or more characters is cut to 19. A shorter one is
                             ' passed to poner_espacios with 19 - length - 1.
                             If nombreCompleto.ToString().Length >= longitud_total Then

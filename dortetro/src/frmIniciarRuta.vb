@@ -104,7 +104,7 @@ Public Class frmIniciarRuta
         ' minus one. For a 10-character name and a 7-character plate that is 37 - (10 + 9) - 1 =
         ' 17. It reaches zero or less once the name plus the bracketed plate come to 36
         ' characters.
-        strLineaNombre = Variables.nombre_conductor + objFunciones.poner_espacios(0, 37 - espaciosNombre - 1) + "[" + Variables.matricula_camion + "]"
+        strLineaNombre = Variables.nombre_conductor + objFunciones.poner_espacios(0, len_cabecera - espaciosNombre - 1) + "[" + Variables.matricula_camion + "]"
         objFunciones = Nothing
 
         senseListCtrl.AddItem(New BribeRia.SenseSDK.SensePanelDividerItem("Divider01", strLineaNombre))

@@ -529,10 +529,10 @@ Public Class frmInicio
         Dim objResponse As System.Net.HttpWebResponse
         Dim strResult, url, xml As String
         Try
-            url = serviceUrl + peticion + "&fecha_envio=" + DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss") + "&v=" + "1.4.0"
+            url = serviceUrl + peticion + "&fecha_envio=" + DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss") + "&v=" + version_app
             objRequest = System.Net.WebRequest.Create(url)
             objRequest.Proxy = Nothing
-            objRequest.Timeout = 90 * 1000 'Timeout de 90 segundos
+            objRequest.Timeout = timeout_peticion * 1000 'Timeout de 90 segundos
             objResponse = DirectCast(objRequest.GetResponse(), System.Net.HttpWebResponse)
             objStream = objResponse.GetResponseStream()
             objReader = New IO.StreamReader(objStream)

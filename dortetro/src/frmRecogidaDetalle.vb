@@ -136,10 +136,10 @@ Public Class frmRecogidaDetalle
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub cargar_recogida_detalle()
-        ' The form starts on keyboard plane 0, so a numeric plane left active from another screen
+        ' The form starts on the Normal keyboard plane, so a numeric plane left active from another screen
         ' does not carry over.
-        If CN50KeyboardPlane.GetCurrentPlane() <> 0 Then
-            CN50KeyboardPlane.KeyBoardPlane = 0
+        If CN50KeyboardPlane.GetCurrentPlane() <> CN50KeyboardPlane.KeyBoardPlanes.Normal Then
+            CN50KeyboardPlane.KeyBoardPlane = CN50KeyboardPlane.KeyBoardPlanes.Normal
         End If
         'Limpiamos las variables de contenido de caracteristicas del ganadero.
         nombre_comprador = String.Empty
@@ -218,7 +218,7 @@ Public Class frmRecogidaDetalle
         Dim texto As String = String.Empty
         ' The gap width is 37 minus both texts minus one. For example, a 3-character name and a
         ' 7-character plate give long_total 12 and a width of 37 - 12 - 1 = 24.
-        texto = nombre_conductor & a.poner_espacios(0, 37 - long_total - 1) & "[" & matricula_camion & "]"
+        texto = nombre_conductor & a.poner_espacios(0, len_cabecera - long_total - 1) & "[" & matricula_camion & "]"
         a = Nothing
         senseListCtrl.AddItem(New BribeRia.SenseSDK.SensePanelDividerItem("Divider01", texto))
 
@@ -1204,10 +1204,10 @@ Public Class frmRecogidaDetalle
     ''' <remarks></remarks>
     Private Sub teclado_normal()
         Try
-            ' Any plane other than 0 is reset to 0. Errors are ignored, so a device without this
+            ' Any plane other than Normal is reset to Normal. Errors are ignored, so a device without this
             ' keyboard API still works.
-            If CN50KeyboardPlane.GetCurrentPlane() <> 0 Then
-                CN50KeyboardPlane.KeyBoardPlane = 0
+            If CN50KeyboardPlane.GetCurrentPlane() <> CN50KeyboardPlane.KeyBoardPlanes.Normal Then
+                CN50KeyboardPlane.KeyBoardPlane = CN50KeyboardPlane.KeyBoardPlanes.Normal
             End If
         Catch ex As Exception
         End Try
@@ -1218,10 +1218,10 @@ Public Class frmRecogidaDetalle
     ''' <remarks></remarks>
     Private Sub teclado_numerico()
         Try
-            ' The switch to plane 1 happens only from plane 0; any other active plane is left as
+            ' The switch to SP1 happens only from Normal; any other active plane is left as
             ' it is.
-            If CN50KeyboardPlane.GetCurrentPlane() = 0 Then
-                CN50KeyboardPlane.KeyBoardPlane = 1
+            If CN50KeyboardPlane.GetCurrentPlane() = CN50KeyboardPlane.KeyBoardPlanes.Normal Then
+                CN50KeyboardPlane.KeyBoardPlane = CN50KeyboardPlane.KeyBoardPlanes.SP1
             End If
         Catch ex As Exception
         End Try

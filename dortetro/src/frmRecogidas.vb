@@ -218,7 +218,7 @@ Public Class frmRecogidas
         ' The second argument to poner_espacios is 37 minus the name, the plate and its two
         ' brackets, minus one more. Example: a 10-character name and a 7-character plate give 37 -
         ' 19 - 1 = 17.
-        encabezado = nombre_conductor & fn.poner_espacios(0, (37 - longitud_total) - 1) & "[" & matricula_camion & "]"
+        encabezado = nombre_conductor & fn.poner_espacios(0, (len_cabecera - longitud_total) - 1) & "[" & matricula_camion & "]"
         fn = Nothing
 
         'Introducimos el conductor y el vehiculo

@@ -202,7 +202,7 @@ Public Class frmRutas
         ' Pads so the bracketed plate sits at the end of a 36-character line, with the brackets
         ' counted in the +2. A 20-character name and a 7-character plate give total_length 29 and
         ' 37 - 29 - 1 = 7 spaces, so 20 + 7 + 9 = 36 characters.
-        infoConductor = Variables.nombre_conductor & f.poner_espacios(0, 37 - total_length - 1) & "[" & Variables.matricula_camion & "]"
+        infoConductor = Variables.nombre_conductor & f.poner_espacios(0, len_cabecera - total_length - 1) & "[" & Variables.matricula_camion & "]"
 
         f = Nothing
         Me.senseListCtrl.AddItem(New SensePanelDividerItem("Divider01", infoConductor))
@@ -601,7 +601,7 @@ Public Class frmRutas
     ''' </summary>
     Public Sub enviarDatos(ByVal peticion As String, ByVal tipo_respuesta As Integer)
         Try
-            Dim url As String = Variables.serviceUrl & peticion & "&fecha_envio=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss") & "&v=1.4.0"
+            Dim url As String = Variables.serviceUrl & peticion & "&fecha_envio=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss") & "&v=" & Variables.version_app
             Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(url)
             ' The response is handled in respCallbackEnvioBandejaSalida, on a thread other than
             ' the UI thread.

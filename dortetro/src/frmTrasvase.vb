@@ -60,7 +60,7 @@ Public Class frmTrasvase
 
         senseListCtrl.Clear()
         Dim f As New funciones
-        senseListCtrl.AddItem(New SensePanelDividerItem("Divider01", nombre_conductor & f.poner_espacios(0, 37 - (nombre_conductor.Length + matricula_camion.Length + 2) - 1) & "[" & matricula_camion & "]"))
+        senseListCtrl.AddItem(New SensePanelDividerItem("Divider01", nombre_conductor & f.poner_espacios(0, len_cabecera - (nombre_conductor.Length + matricula_camion.Length + 2) - 1) & "[" & matricula_camion & "]"))
         f = Nothing
     End Sub
 

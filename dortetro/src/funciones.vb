@@ -40,10 +40,10 @@ Public Class funciones
         Dim webResponse As HttpWebResponse = Nothing
 
         Try
-            Dim Url As String = Variables.serviceUrl & peticion & "&fecha_envio=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss") & "&v=1.4.0"
+            Dim Url As String = Variables.serviceUrl & peticion & "&fecha_envio=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss") & "&v=" & Variables.version_app
 
             Dim solicitudWeb As WebRequest = WebRequest.Create(Url)
-            solicitudWeb.Timeout = 90000
+            solicitudWeb.Timeout = Variables.timeout_peticion * 1000
             Dim flujo As Stream
 
             Dim peticion_inicio As String = "?accion=inicio_peticion_actualizacion" _
