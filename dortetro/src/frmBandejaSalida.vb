@@ -679,9 +679,7 @@ Public Class frmBandejaSalida
             Cursor.Current = Cursors.Default
             If actualizacion_datos Then
 
-                Dim returnValue As DialogResult
-
-                returnValue = SenseAPIs.SenseMessageBox.Show("Los datos de la aplicación se han actualizado correctamente.", "Actualizar Datos", SenseMessageBoxButtons.OK)
+                SenseAPIs.SenseMessageBox.Show("Los datos de la aplicación se han actualizado correctamente.", "Actualizar Datos", SenseMessageBoxButtons.OK)
 
                 _ObjFormRutas = frmRutas.GetInstance
                 ' Routes are reloaded only when the routes form reports it has been loaded.
@@ -695,9 +693,7 @@ Public Class frmBandejaSalida
 
 
             Else
-                Dim returnValue As DialogResult
-
-                returnValue = SenseAPIs.SenseMessageBox.Show("En estos momentos no se puede actualizar los datos de la aplicación.", "Actualizar Datos", SenseMessageBoxButtons.OK)
+                SenseAPIs.SenseMessageBox.Show("En estos momentos no se puede actualizar los datos de la aplicación.", "Actualizar Datos", SenseMessageBoxButtons.OK)
 
             End If
 

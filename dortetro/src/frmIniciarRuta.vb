@@ -198,7 +198,7 @@ Public Class frmIniciarRuta
                     Dim strVariables As String = "?accion=actualizacion_manual&imei=" + Variables.imei + "&fecha_dispositivo=" + Date.Now.ToString("dd/MM/yyyy HH:mm:ss")
 
                     Dim objFunciones As New dortetro.funciones
-                    Dim resultado As String = CStr(objFunciones.guardar_bandeja_salida(strVariables))
+                    objFunciones.guardar_bandeja_salida(strVariables)
                     objFunciones = Nothing
 
                 Else
@@ -256,7 +256,7 @@ Public Class frmIniciarRuta
             ' The shutdown event is queued before shutdown.exe starts, so the row is in the outbox
             ' before the device begins to power off.
             Dim objFunciones As New dortetro.funciones
-            Dim resultado As String = CStr(objFunciones.guardar_bandeja_salida(strVariables))
+            objFunciones.guardar_bandeja_salida(strVariables)
             objFunciones = Nothing
 
             ' If shutdown.exe fails to start, the failure is ignored and the application still

@@ -104,7 +104,7 @@ Public Class frmInicio
             Dim objFunc As funciones
             cad_aux = "?accion=inicio_app" + "&imei=" + imei + "&fecha_dispositivo=" + DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
             objFunc = New funciones()
-            Dim imei_elemento_bandeja As String = objFunc.guardar_bandeja_salida(cad_aux)
+            objFunc.guardar_bandeja_salida(cad_aux)
             objFunc = Nothing
         End If
         formInicioCargado = True
@@ -329,7 +329,6 @@ Public Class frmInicio
     End Sub
     Public Sub iniciar_sesion(ByVal imei As String, ByVal login As String, ByVal pass As String)
         Dim sql As String
-        Dim sResponse As Object
         Dim xmlString As String = String.Empty
         Dim xmlRespuesta As System.Xml.XmlDocument
         Dim cad As String
@@ -479,18 +478,15 @@ Public Class frmInicio
             End Try
         End If
         xmlRespuesta = Nothing
-        sResponse = New Object()
-        sResponse = xmlString
-        AccesoUInicio(sResponse)
+        AccesoUInicio(xmlString)
     End Sub
     Public Sub check_actualizacion(ByVal imei As String, ByVal login As String, ByVal pass As String)
-        Dim sResponse As Object
         Dim xmlString As String = String.Empty
         Dim cad As String
         cad = "?accion=check_actualizacion&imei=" + imei + "&login=" + Uri.EscapeDataString(login) + "&clave=" + pass + "&fecha_dispositivo=" + DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
         Dim objFunc As funciones
         objFunc = New funciones()
-        Dim imei_elemento_bandeja As String = objFunc.guardar_bandeja_salida(cad)
+        objFunc.guardar_bandeja_salida(cad)
         objFunc = Nothing
 
 
@@ -516,9 +512,7 @@ Public Class frmInicio
 
 
         xmlString = "OK"
-        sResponse = New Object()
-        sResponse = xmlString
-        AccesoUInicio(sResponse)
+        AccesoUInicio(xmlString)
     End Sub
     Public Function enviarDatos(ByVal peticion As String) As Xml.XmlDocument
         Dim xmlResponse As New Xml.XmlDocument()
@@ -552,10 +546,7 @@ Public Class frmInicio
                 "</datos>"
             xmlResponse.LoadXml(xml)
         End Try
-        Dim xmlValueToReturn As System.Xml.XmlDocument = xmlResponse
-        xmlResponse = Nothing
-
-        Return xmlValueToReturn
+        Return xmlResponse
     End Function
 
     Public Function cargar_datos(ByVal xmlRespuesta As Xml.XmlDocument) As String
@@ -908,7 +899,7 @@ Public Class frmInicio
             'registramos la salida en el servidor
             Dim cad_aux = "?accion=apagar_app" + "&imei=" + imei + "&fecha_dispositivo=" + DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
             Dim objFunc = New funciones()
-            Dim imei_elemento_bandeja As String = objFunc.guardar_bandeja_salida(cad_aux)
+            objFunc.guardar_bandeja_salida(cad_aux)
             objFunc = Nothing
 
             Dim myProcess As New System.Diagnostics.Process()

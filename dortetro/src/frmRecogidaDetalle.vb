@@ -469,7 +469,7 @@ Public Class frmRecogidaDetalle
                     ' timestamp with seconds.
                     Dim datosVariables As String = "?accion=actualizacion_manual&imei=" & imei & "&fecha_dispositivo=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
                     Dim a As New funciones
-                    Dim resultado As String = a.guardar_bandeja_salida(datosVariables)
+                    a.guardar_bandeja_salida(datosVariables)
                     a = Nothing
                 Else
                     SenseMessageBox.Show("Ya hay una solicitud de actualización pendiente. Espere a que concluya la solicitud anterior.", "Actualizar Datos", SenseMessageBoxButtons.OK)
@@ -526,7 +526,7 @@ Public Class frmRecogidaDetalle
             'Guardamos el registro de la app
             Dim datosVariables As String = "?accion=apagar_app&imei=" & imei & "&fecha_dispositivo=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
             Dim a As New funciones
-            Dim resultado As String = a.guardar_bandeja_salida(datosVariables)
+            a.guardar_bandeja_salida(datosVariables)
             a = Nothing
 
             'Apagamos el terminal

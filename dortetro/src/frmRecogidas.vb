@@ -441,7 +441,6 @@ Public Class frmRecogidas
 
             'Comprobamos si hay alguna actualizacion pendiente.
             sql = "select * from bandeja_salida where enviado=0 and variables like '%actualizacion_manual%'"
-            Dim IdRecogida As String
             Try
 
                 cn.Open()
@@ -458,7 +457,7 @@ Public Class frmRecogidas
                     vars_ident = "?accion=actualizacion_manual&imei=" & Variables.imei & "&fecha_dispositivo=" & Date.Now.ToString("dd/MM/yyyy HH:mm:ss")
                     'definimos la clase
                     Dim funciones As New funciones
-                    IdRecogida = funciones.guardar_bandeja_salida(vars_ident)
+                    funciones.guardar_bandeja_salida(vars_ident)
                     funciones = Nothing
                 Else
                     BribeRia.SenseSDK.DrawingCE.SenseAPIs.SenseMessageBox.Show("Ya hay una solicitud de actualización pendiente. Espere a que concluya la solicitud anterior.", "Actualizar Datos", BribeRia.SenseSDK.SenseMessageBoxButtons.OK)
@@ -505,13 +504,12 @@ Public Class frmRecogidas
         If BribeRia.SenseSDK.DrawingCE.SenseAPIs.SenseMessageBox.Show("Está a punto de salir de la aplicación y de apagar el terminal.¿Está usted seguro?", "Cerrar Aplicación", BribeRia.SenseSDK.SenseMessageBoxButtons.OKCancel) = DialogResult.OK Then
             'guardamos la bandeja de salida
             Dim vars_ident As String
-            Dim IdRecogida As String
             ' The shutdown entry is queued before shutdown.exe is started, so it is stored even if
             ' the process fails to launch.
             vars_ident = "?accion=apagar_app&imei=" & Variables.imei & "&fecha_dispositivo=" & Date.Now.ToString("dd/MM/yyyy HH:mm:ss")
             'definimos la clase
             Dim funciones As New funciones
-            IdRecogida = funciones.guardar_bandeja_salida(vars_ident)
+            funciones.guardar_bandeja_salida(vars_ident)
             funciones = Nothing
 
 

@@ -542,10 +542,7 @@ Public Class frmRutas
                     End If
                     ' Queue drained: "OK" goes to AccesoUBandejaSalida, which for that value only
                     ' re-enables the timer.
-                    Dim off_relay_response_output As Object
-                    off_relay_response_output = New Object()
-                    off_relay_response_output = "OK"
-                    Me.Invoke(New Action(Of Object)(AddressOf AccesoUBandejaSalida), New Object() {off_relay_response_output})
+                    Me.Invoke(New Action(Of Object)(AddressOf AccesoUBandejaSalida), New Object() {"OK"})
 
                 End If
             Else
@@ -569,10 +566,7 @@ Public Class frmRutas
                     cn = Nothing
                 End If
 
-                Dim off_relay_response_output As Object
-                off_relay_response_output = New Object()
-                off_relay_response_output = "OK"
-                Me.Invoke(New Action(Of Object)(AddressOf AccesoUBandejaSalida), New Object() {off_relay_response_output})
+                Me.Invoke(New Action(Of Object)(AddressOf AccesoUBandejaSalida), New Object() {"OK"})
             End If
 
         Catch ex As Exception
@@ -681,10 +675,7 @@ Public Class frmRutas
                         ' dtRutasAux here only serves to count the unsent rows left after this one
                         ' was marked.
                         If Me.dtRutasAux.Rows.Count = 0 Then
-                            Dim off_relay_response_output As Object
-                            off_relay_response_output = New Object()
-                            off_relay_response_output = datoEnvioRespuesta
-                            Me.Invoke(New Action(Of Object)(AddressOf AccesoUBandejaSalida), New Object() {off_relay_response_output})
+                            Me.Invoke(New Action(Of Object)(AddressOf AccesoUBandejaSalida), New Object() {datoEnvioRespuesta})
                         Else
                             Call tmrTickerEnvioAuxiliar(True)
                         End If
@@ -794,7 +785,7 @@ Public Class frmRutas
                     'Debemos apuntar un registro con la cancelación de la actualización para poder hacer seguimiento
                     Dim datosCancelacion As String = "?accion=cancelacion_actualizacion_automatica&imei=" & Variables.imei & "&fecha_dispositivo=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
                     Dim f As New funciones
-                    Dim responseG As String = f.guardar_bandeja_salida(datosCancelacion)
+                    f.guardar_bandeja_salida(datosCancelacion)
                     f = Nothing
                 End If
             ' The driver's row in inicios_sesion is deleted before returning to frmInicio, so the
@@ -833,7 +824,6 @@ Public Class frmRutas
     End Sub
 
     Private Sub ReiniciarTimerEnvio(ByVal obj As Object)
-        Dim response As String = Convert.ToString(obj)
         tmrTickerEnvio.Enabled = True
     End Sub
 
@@ -874,7 +864,7 @@ Public Class frmRutas
                 If Not reader.Read Then
                     Dim datosActualizacionManual As String = "?accion=actualizacion_manual&imei=" & Variables.imei & "&fecha_dispositivo=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
                     Dim f As New funciones
-                    Dim responseG As String = f.guardar_bandeja_salida(datosActualizacionManual)
+                    f.guardar_bandeja_salida(datosActualizacionManual)
                     f = Nothing
                 Else
                     'Ya hay una solicitud de actualizacion
@@ -925,7 +915,7 @@ Public Class frmRutas
             ' run of the send timer.
             Dim datos As String = "?accion=apagar_app&imei=" & Variables.imei & "&fecha_dispositivo=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
             Dim f As New funciones
-            Dim response As String = f.guardar_bandeja_salida(datos)
+            f.guardar_bandeja_salida(datos)
             f = Nothing
             Try
                 Dim newProc = New System.Diagnostics.Process()

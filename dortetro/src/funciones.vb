@@ -50,7 +50,7 @@ Public Class funciones
             & "&imei=" & Variables.imei _
             & "&id_conductor=" & Variables.id_conductor _
             & "&fecha_dispositivo=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
-            Dim vbs_inicio As Boolean = guardar_bandeja_salida(peticion_inicio)
+            guardar_bandeja_salida(peticion_inicio)
 
 
             solicitudWeb.Proxy = Nothing
@@ -61,7 +61,7 @@ Public Class funciones
             & "&imei=" & Variables.imei _
             & "&id_conductor=" & Variables.id_conductor _
             & "&fecha_dispositivo=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
-            Dim vbs_fin As Boolean = guardar_bandeja_salida(peticion_fin)
+            guardar_bandeja_salida(peticion_fin)
 
             flujo = webResponse.GetResponseStream
 
@@ -245,13 +245,13 @@ Public Class funciones
                 cn = Nothing
             End If
 
-            Dim peticion_inicio As String = "?accion=fin_actualizacion&res=1" _
+            Dim peticion_fin As String = "?accion=fin_actualizacion&res=1" _
             & "&imei=" & Variables.imei _
             & "&id_conductor=" & Variables.id_conductor _
             & "&fecha_dispositivo=" & DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss")
-            Dim vbs_inicio As Boolean = guardar_bandeja_salida(peticion_inicio)
+            Dim vbs_fin As Boolean = guardar_bandeja_salida(peticion_fin)
 
-            Return vbs_inicio And Not sql_fallida
+            Return vbs_fin And Not sql_fallida
 
         Catch ex As Exception
             If Not cm Is Nothing Then
