@@ -132,7 +132,7 @@ Public Class frmBandejaSalida
                         variables_default = dt_bandeja_salida_pendientes.Rows(i).Item("variables").ToString
 
                         If variables_default <> "" Then
-                            datos = variables_default.Split(CType("&", Char))
+                            datos = variables_default.Split("&"c)
 
                             If IsArray(datos) Then
 
@@ -144,7 +144,7 @@ Public Class frmBandejaSalida
                                 For Each campo As String In datos
                                     var = String.Empty
                                     If campo <> "" Then
-                                        datos_campo = campo.Split(CType("=", Char))
+                                        datos_campo = campo.Split("="c)
 
                                         If IsArray(datos_campo) Then
 
@@ -214,7 +214,7 @@ Public Class frmBandejaSalida
                         variables_default = dt_bandeja_salida_hechos.Rows(i).Item("variables").ToString
 
                         If variables_default <> "" Then
-                            datos = variables_default.Split(CType("&", Char))
+                            datos = variables_default.Split("&"c)
 
                             If IsArray(datos) Then
 
@@ -223,7 +223,7 @@ Public Class frmBandejaSalida
                                 For Each campo As String In datos
                                     var = String.Empty
                                     If campo <> "" Then
-                                        datos_campo = campo.Split(CType("=", Char))
+                                        datos_campo = campo.Split("="c)
 
                                         If IsArray(datos_campo) Then
 

@@ -157,10 +157,10 @@ Public Class frmRecogidaDetalle
         cad_depositos = String.Empty
 
         'Título
-        If CStr(nombre_ganadero).Length > 22 Then
-            ssHRecogidaDetalle.Text = Microsoft.VisualBasic.Left(CStr(nombre_ganadero), 22)
+        If nombre_ganadero.Length > 22 Then
+            ssHRecogidaDetalle.Text = Microsoft.VisualBasic.Left(nombre_ganadero, 22)
         Else
-            ssHRecogidaDetalle.Text = CStr(nombre_ganadero)
+            ssHRecogidaDetalle.Text = nombre_ganadero
         End If
 
         'Datos vacios iniciales.
@@ -231,7 +231,7 @@ Public Class frmRecogidaDetalle
         ElseIf estado_ruta = "2" Then
             estado = "Finalizada"
         End If
-        senseListCtrl.AddItem(New BribeRia.SenseSDK.SensePanelDividerItem("Divider02", "-----" & nombre_ruta.ToString & "-----[" & estado & "]"))
+        senseListCtrl.AddItem(New BribeRia.SenseSDK.SensePanelDividerItem("Divider02", "-----" & nombre_ruta & "-----[" & estado & "]"))
 
         dsRecogidasDetalle = New DataSet()
         cn = New SqlCeConnection(connectionString)
@@ -1074,7 +1074,7 @@ Public Class frmRecogidaDetalle
                 cm.Parameters.AddWithValue("@codigo", codigo_ruta)
                 cm.ExecuteNonQuery()
                 cm = Nothing
-                estado_ruta = CStr(1)
+                estado_ruta = "1"
             Catch ex As Exception
             End Try
         End If

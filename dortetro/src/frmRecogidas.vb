@@ -233,7 +233,7 @@ Public Class frmRecogidas
         ElseIf estado_ruta = "2" Then
             estado_texto = "Finalizada"
         End If
-        Call Me.senseListCtrl.AddItem(New BribeRia.SenseSDK.SensePanelDividerItem("Divider02", "-----" & CType(nombre_ruta, String).ToString & "-----" & "[" & estado_texto & "]"))
+        Call Me.senseListCtrl.AddItem(New BribeRia.SenseSDK.SensePanelDividerItem("Divider02", "-----" & nombre_ruta & "-----" & "[" & estado_texto & "]"))
 
 
         '***********************     RECOGEMOS LAS RECOGIDAS ASOCIADAS A LA RUTA    *****************************
