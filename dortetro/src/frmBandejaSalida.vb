@@ -127,7 +127,7 @@ Public Class frmBandejaSalida
                     ' a row here would shift every later mapping, so this check must never filter
                     ' out a row the query returned.
                     If dt_bandeja_salida_pendientes.Rows(i).Item("enviado").ToString = "0" Then
-                        Dim T03 As New MyPanelItem1
+                        Dim newItem As New MyPanelItem1
 
                         variables_default = dt_bandeja_salida_pendientes.Rows(i).Item("variables").ToString
 
@@ -180,12 +180,12 @@ Public Class frmBandejaSalida
                             End If
                         End If
 
-                        T03.ShowSeparator = True
+                        newItem.ShowSeparator = True
                         ' Pending texts are shown in upper case; sent texts below keep their
                         ' stored case.
-                        T03.SecondaryText = String.Format("{0}", "[" + dt_bandeja_salida_pendientes.Rows(i).Item("id").ToString + "] " + variables.ToUpper)
-                        AddHandler T03.OnClick, AddressOf OnClickGeneric_Pendientes
-                        senseListCtrl.AddItem(T03)
+                        newItem.SecondaryText = String.Format("{0}", "[" + dt_bandeja_salida_pendientes.Rows(i).Item("id").ToString + "] " + variables.ToUpper)
+                        AddHandler newItem.OnClick, AddressOf OnClickGeneric_Pendientes
+                        senseListCtrl.AddItem(newItem)
 
 
                     End If
@@ -193,11 +193,11 @@ Public Class frmBandejaSalida
                 Next
             Else
 
-                Dim T07 As New MyPanelItem1
+                Dim newItem As New MyPanelItem1
 
-                T07.PrimaryText = String.Format("{0}", "Sin envios pendientes.")
+                newItem.PrimaryText = String.Format("{0}", "Sin envios pendientes.")
 
-                senseListCtrl.AddItem(T07)
+                senseListCtrl.AddItem(newItem)
             End If
 
             senseListCtrl.AddItem(New SensePanelDividerItem("Divider04", "--------------------ENVIADOS---------------------"))
@@ -209,7 +209,7 @@ Public Class frmBandejaSalida
                     variables = String.Empty
 
                     If dt_bandeja_salida_hechos.Rows(i).Item("enviado").ToString = "1" Then
-                        Dim T06 As New MyPanelItem1
+                        Dim newItem As New MyPanelItem1
 
                         variables_default = dt_bandeja_salida_hechos.Rows(i).Item("variables").ToString
 
@@ -255,10 +255,10 @@ Public Class frmBandejaSalida
                             End If
                         End If
 
-                        T06.ShowSeparator = True
-                        T06.SecondaryText = String.Format("{0}", "[" + dt_bandeja_salida_hechos.Rows(i).Item("id").ToString + "] " + variables)
-                        AddHandler T06.OnClick, AddressOf OnClickGeneric_Hechos
-                        senseListCtrl.AddItem(T06)
+                        newItem.ShowSeparator = True
+                        newItem.SecondaryText = String.Format("{0}", "[" + dt_bandeja_salida_hechos.Rows(i).Item("id").ToString + "] " + variables)
+                        AddHandler newItem.OnClick, AddressOf OnClickGeneric_Hechos
+                        senseListCtrl.AddItem(newItem)
 
                     End If
 
@@ -266,10 +266,10 @@ Public Class frmBandejaSalida
                 Next
             Else
 
-                Dim T08 As New MyPanelItem1
+                Dim newItem As New MyPanelItem1
 
-                T08.PrimaryText = String.Format("{0}", "Sin envios realizados.")
-                senseListCtrl.AddItem(T08)
+                newItem.PrimaryText = String.Format("{0}", "Sin envios realizados.")
+                senseListCtrl.AddItem(newItem)
 
             End If
 
@@ -277,10 +277,10 @@ Public Class frmBandejaSalida
         Else 'Si NO hay datos guardados en la bandeja de salida
 
 
-            Dim T10 As New MyPanelItem1
+            Dim newItem As New MyPanelItem1
 
-            T10.PrimaryText = String.Format("{0}", "No hay envios guardados.")
-            senseListCtrl.AddItem(T10)
+            newItem.PrimaryText = String.Format("{0}", "No hay envios guardados.")
+            senseListCtrl.AddItem(newItem)
 
         End If
 
@@ -310,9 +310,8 @@ Public Class frmBandejaSalida
 
         End Try
 
-        Dim idb As String = CType(dt_bandeja_salida_pendientes.Rows(dr).Item("variables"), String)
+        Dim variables_envio As String = CType(dt_bandeja_salida_pendientes.Rows(dr).Item("variables"), String)
 
-        Dim encolado As String = CType(dt_bandeja_salida_pendientes.Rows(dr).Item("enviado"), String)
 
 
         '--------opcion 1---------
@@ -331,14 +330,14 @@ Public Class frmBandejaSalida
             ' unsent. Example: "?accion=x&tipo=1" becomes
             ' "?accion=x&tipo=1&borrado=1&pendiente=1", and then "&id_bandeja_salida=57" once the
             ' new id is known.
-            idb = idb & "&borrado=1&pendiente=1"
+            variables_envio = variables_envio & "&borrado=1&pendiente=1"
             Try
                 cn.Open()
 
                 sql = "insert into bandeja_salida (variables,enviado) values (@VBS,@EBS)"
                 cm = New SqlCeCommand(sql, cn)
                 Try
-                    cm.Parameters.Add("@VBS", idb)
+                    cm.Parameters.Add("@VBS", variables_envio)
 
                 Catch ex As Exception
                     cm.Parameters.Add("@VBS", "?accion=error")
@@ -369,12 +368,12 @@ Public Class frmBandejaSalida
                 End If
 
 
-                idb = idb & "&id_bandeja_salida=" & id_bandeja_salida_insertado
+                variables_envio = variables_envio & "&id_bandeja_salida=" & id_bandeja_salida_insertado
                 ' The notice for a pending entry goes back to enviado=0, so it is queued for
                 ' sending like any other entry.
                 sql = "update bandeja_salida set variables=@VBS, enviado=0 where id=@IDB"
                 cm = New SqlCeCommand(sql, cn)
-                cm.Parameters.Add("@VBS", idb)
+                cm.Parameters.Add("@VBS", variables_envio)
                 cm.Parameters.Add("@IDB", id_bandeja_salida_insertado)
                 cm.ExecuteNonQuery()
                 cm = Nothing
@@ -454,9 +453,8 @@ Public Class frmBandejaSalida
 
         End Try
 
-        Dim idb As String = CType(dt_bandeja_salida_hechos.Rows(dr).Item("variables"), String)
+        Dim variables_envio As String = CType(dt_bandeja_salida_hechos.Rows(dr).Item("variables"), String)
 
-        Dim encolado As String = CType(dt_bandeja_salida_hechos.Rows(dr).Item("enviado"), String)
 
 
         '--------opcion 1---------
@@ -471,14 +469,14 @@ Public Class frmBandejaSalida
 
             Dim id_bandeja_salida_insertado As Integer = 0
 
-            idb = idb & "&borrado=1&pendiente=0"
+            variables_envio = variables_envio & "&borrado=1&pendiente=0"
             Try
                 cn.Open()
 
                 sql = "insert into bandeja_salida (variables,enviado) values (@VBS,@EBS)"
                 cm = New SqlCeCommand(sql, cn)
                 Try
-                    cm.Parameters.Add("@VBS", idb)
+                    cm.Parameters.Add("@VBS", variables_envio)
 
                 Catch ex As Exception
                     cm.Parameters.Add("@VBS", "?accion=error")
@@ -505,12 +503,12 @@ Public Class frmBandejaSalida
 
                 End If
 
-                idb = idb & "&id_bandeja_salida=" & id_bandeja_salida_insertado
+                variables_envio = variables_envio & "&id_bandeja_salida=" & id_bandeja_salida_insertado
                 ' The notice for an already sent entry is stored with enviado=1, so it appears
                 ' among the sent entries.
                 sql = "update bandeja_salida set variables=@VBS, enviado=1 where id=@IDB"
                 cm = New SqlCeCommand(sql, cn)
-                cm.Parameters.Add("@VBS", idb)
+                cm.Parameters.Add("@VBS", variables_envio)
                 cm.Parameters.Add("@IDB", id_bandeja_salida_insertado)
                 cm.ExecuteNonQuery()
                 cm = Nothing
@@ -665,14 +663,14 @@ Public Class frmBandejaSalida
                 cn = Nothing
             End If
 
-            ' variables_default is passed empty, and the result decides which message is shown.
+            ' grupo_rutas is passed empty, and the result decides which message is shown.
             Dim actualizacion_datos As Boolean = False
 
             Dim conect_funciones As New funciones
 
-            Dim variables_default As String = String.Empty
+            Dim grupo_rutas As String = String.Empty
 
-            actualizacion_datos = conect_funciones.actualizacion_datos(variables_default)
+            actualizacion_datos = conect_funciones.actualizacion_datos(grupo_rutas)
             conect_funciones = Nothing
 
 

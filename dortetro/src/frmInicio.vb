@@ -384,9 +384,9 @@ Public Class frmInicio
                         Cursor.Current = Cursors.WaitCursor
                         id_conductor = xmlRespuesta.SelectSingleNode("//datos/conductor/id").InnerText
 
-                        Dim cad_elementos_bandeja_salida2 As String = String.Empty
+                        Dim grupo_rutas As String = String.Empty
                         Dim objFunc = New funciones()
-                        If objFunc.actualizacion_datos(cad_elementos_bandeja_salida2) Then
+                        If objFunc.actualizacion_datos(grupo_rutas) Then
                             BribeRia.SenseSDK.DrawingCE.SenseAPIs.SenseMessageBox.Show("Los datos de la aplicación se han actualizado correctamente.", "Actualizar Datos", BribeRia.SenseSDK.SenseMessageBoxButtons.OK)
                         Else
                             BribeRia.SenseSDK.DrawingCE.SenseAPIs.SenseMessageBox.Show("En estos momentos no se puede actualizar los datos de la aplicación.", "Actualizar Datos", BribeRia.SenseSDK.SenseMessageBoxButtons.OK)

@@ -22,7 +22,7 @@ Public Class frmRutas
     Private daEnvios As SqlCeDataAdapter
     Private dsEnvios As DataSet
     Public dtRutas As DataTable
-    Public dtRutasAux As DataTable
+    Public dtEnvios As DataTable
 
     Private Shared _ObjSingleton As frmRutas = Nothing
     Private Shared _Mutex As System.Threading.Mutex = Nothing
@@ -207,9 +207,9 @@ Public Class frmRutas
         f = Nothing
         Me.senseListCtrl.AddItem(New SensePanelDividerItem("Divider01", infoConductor))
 
-        Dim bDown As Microsoft.Drawing.IImage = Me._getIImageFromResource(IIf(Me._isVGA(), "rutaNoEmpezada_big", "rutaNoEmpezada_small"))
-        Dim bDowno As Microsoft.Drawing.IImage = Me._getIImageFromResource(IIf(Me._isVGA(), "rutaEmpezada_big", "rutaEmpezada_small"))
-        Dim bDownf As Microsoft.Drawing.IImage = Me._getIImageFromResource(IIf(Me._isVGA(), "rutaFinalizada_big", "rutaFinalizada_small"))
+        Dim imgRutaNoEmpezada As Microsoft.Drawing.IImage = Me._getIImageFromResource(IIf(Me._isVGA(), "rutaNoEmpezada_big", "rutaNoEmpezada_small"))
+        Dim imgRutaEmpezada As Microsoft.Drawing.IImage = Me._getIImageFromResource(IIf(Me._isVGA(), "rutaEmpezada_big", "rutaEmpezada_small"))
+        Dim imgRutaFinalizada As Microsoft.Drawing.IImage = Me._getIImageFromResource(IIf(Me._isVGA(), "rutaFinalizada_big", "rutaFinalizada_small"))
 
         Dim i As Integer
 
@@ -224,15 +224,15 @@ Public Class frmRutas
                 ' item indexes aligned with rows.
                 Dim estado_ruta As String = CStr(dtRutas.Rows(i).Item(5))
                 If estado_ruta = "0" Then
-                    li.Thumbnail = bDown
+                    li.Thumbnail = imgRutaNoEmpezada
                     li.PrimaryText = String.Format("{0}", CStr(dtRutas.Rows(i).Item(2)))
                     AddHandler li.OnClick, AddressOf OnClickGeneric
                 ElseIf estado_ruta = "1" Then
-                    li.Thumbnail = bDowno
+                    li.Thumbnail = imgRutaEmpezada
                     li.PrimaryText = String.Format("{0}", CStr(dtRutas.Rows(i).Item(2)))
                     AddHandler li.OnClick, AddressOf OnClickGeneric
                 ElseIf estado_ruta = "2" Then
-                    li.Thumbnail = bDownf
+                    li.Thumbnail = imgRutaFinalizada
                     ' Finished routes show their name as SecondaryText instead of PrimaryText.
                     li.SecondaryText = String.Format("{0}", CStr(dtRutas.Rows(i).Item(2)))
                     AddHandler li.OnClick, AddressOf OnClickGeneric
@@ -655,7 +655,7 @@ Public Class frmRutas
                         Me.dsEnvios = New DataSet()
                         daEnvios.Fill(Me.dsEnvios, "elementos_bandeja_salida")
                         daEnvios = Nothing
-                        Me.dtRutasAux = Me.dsEnvios.Tables("elementos_bandeja_salida")
+                        Me.dtEnvios = Me.dsEnvios.Tables("elementos_bandeja_salida")
                         Me.dsEnvios = Nothing
 
                         sql = "update semaforo set activo=0, fecha=''"
@@ -672,9 +672,9 @@ Public Class frmRutas
                             cn = Nothing
                         End If
 
-                        ' dtRutasAux here only serves to count the unsent rows left after this one
+                        ' dtEnvios here only serves to count the unsent rows left after this one
                         ' was marked.
-                        If Me.dtRutasAux.Rows.Count = 0 Then
+                        If Me.dtEnvios.Rows.Count = 0 Then
                             Me.Invoke(New Action(Of Object)(AddressOf AccesoUBandejaSalida), New Object() {datoEnvioRespuesta})
                         Else
                             Call tmrTickerEnvioAuxiliar(True)
@@ -767,8 +767,8 @@ Public Class frmRutas
                     Cursor.Current = Cursors.WaitCursor
                     Dim solicitud_actualizacion As Boolean = False
                     Dim f As New funciones
-                    Dim link_aplicacion As String = String.Empty
-                    solicitud_actualizacion = f.actualizacion_datos(link_aplicacion)
+                    Dim grupo_rutas As String = String.Empty
+                    solicitud_actualizacion = f.actualizacion_datos(grupo_rutas)
                     f = Nothing
                     Cursor.Current = Cursors.Default
                     If solicitud_actualizacion Then
