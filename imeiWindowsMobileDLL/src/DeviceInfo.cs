@@ -66,7 +66,6 @@ namespace imeiWindowsMobileDLL
             // the parameter block it is given.
             lpLineInitializeExParams.dwTotalSize = (uint)Marshal.SizeOf(lpLineInitializeExParams);
             lpLineInitializeExParams.dwNeededSize = lpLineInitializeExParams.dwTotalSize;
-            lpLineInitializeExParams.dwUsedSize = lpLineInitializeExParams.dwUsedSize;
             // Option value 2 selects the event-handle notification mechanism, which is why no
             // callback is passed to lineInitializeEx.
             lpLineInitializeExParams.dwOptions = 0x000000002;

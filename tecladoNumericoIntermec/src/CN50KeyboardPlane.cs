@@ -116,8 +116,6 @@ namespace tecladoNumericoIntermec
       buffOut[0] = 153; // virtual key 153 equals Fn key
       int bytesout = 0;
 
-      System.IntPtr pBytesOut = System.IntPtr.Zero;
-
       // A creation disposition of 0 and access of 0 are passed as is. CreateFile returns
       // INVALID_HANDLE_VALUE (-1) on failure, which is checked next.
       int hDevice = CreateFile(KEYPAD_DEVICE_NAME, 0x0, 0, IntPtr.Zero, 0, 0, IntPtr.Zero);
@@ -126,18 +124,18 @@ namespace tecladoNumericoIntermec
       if (hDevice != -1)
       {
         // 2 calls to simulate pressing Fn key
-        DeviceIoControl(hDevice, IOCTL_SET_VK_KEYDOWN, buffOut, 1, null, 0, ref bytesout, pBytesOut);
+        DeviceIoControl(hDevice, IOCTL_SET_VK_KEYDOWN, buffOut, 1, null, 0, ref bytesout, IntPtr.Zero);
         // Key-up must follow key-down with the same virtual key, or the driver may treat Fn as
         // still held. The results of both calls are not checked.
-        DeviceIoControl(hDevice, IOCTL_SET_VK_KEYUP, buffOut, 1, null, 0, ref bytesout, pBytesOut);
+        DeviceIoControl(hDevice, IOCTL_SET_VK_KEYUP, buffOut, 1, null, 0, ref bytesout, IntPtr.Zero);
         // close handle opened by function CreateFile
         CloseHandle(hDevice);
       }
     }
 
-    public static CN50KeyboardPlane.KeyBoardPlanes GetCurrentPlane()
+    public static KeyBoardPlanes GetCurrentPlane()
     {
-      CN50KeyboardPlane.KeyBoardPlanes currentPlane = CN50KeyboardPlane.KeyBoardPlanes.Unknown;
+      KeyBoardPlanes currentPlane = KeyBoardPlanes.Unknown;
       byte[] buffOut = new byte[4];
       int bytesout = 0;
       int res = 0;
@@ -153,7 +151,7 @@ namespace tecladoNumericoIntermec
           {
             // Only the low byte of the 4-byte output is read. A byte not listed in KeyBoardPlanes
             // still casts into the enum without error.
-            currentPlane = (CN50KeyboardPlane.KeyBoardPlanes)buffOut[0];
+            currentPlane = (KeyBoardPlanes)buffOut[0];
           }
         // close handle opened by function CreateFile
         CloseHandle(hDevice);
@@ -175,14 +173,14 @@ namespace tecladoNumericoIntermec
         // Loops until the driver reports the wanted plane. Each pass sends one Fn press and
         // re-reads the plane. It stops early once the plane comes back to where it started, so an
         // unreachable value (such as Unknown) costs at most one full cycle.
-        while ((currentPlane != value))
+        while (currentPlane != value)
         {
           ToggleKeyboardPlane();
           currentPlane = GetCurrentPlane();
           // Without this check, a failed read or an unreachable target would loop forever. If
           // GetCurrentPlane fails on the first read and again after a toggle, both reads are
           // Unknown and this break fires after one press.
-          if ((currentPlane == initialPlane)) break;
+          if (currentPlane == initialPlane) break;
         }
 
       }
