@@ -111,7 +111,7 @@ Public Partial Class frmInformeRuta
         Dim f As New funciones
         Dim oPanelItem1 As MyPanelItem1
         Dim nombreCompleto As String = String.Empty
-        Dim matricula As String
+        Dim encabezado As String
         Dim nombre As String
         Dim numero_espacios As Integer = 0
         Dim longitud_nombre As Integer = 0
@@ -127,14 +127,14 @@ Public Partial Class frmInformeRuta
         ' The list is cleared first, so calling cargar_informe again rebuilds it instead of
         ' appending to it.
         Me.senseListCtrl.Clear()
-        matricula = String.Empty
+        encabezado = String.Empty
         longitud_nombre = Variables.nombre_conductor.Length
         longitud_codigo = (Variables.matricula_camion.Length + 2)
         numero_espacios = longitud_nombre + longitud_codigo
         ' The header is padded to 37 columns. With a 10-character driver name and plate "1234ABC"
         ' (7 + 2 brackets = 9), the second argument to poner_espacios is 37 - 19 - 1 = 17.
-        matricula = Variables.nombre_conductor + f.poner_espacios(0, len_cabecera - numero_espacios - 1) + "[" + Variables.matricula_camion + "]"
-        senseListCtrl.AddItem(New SensePanelDividerItem("Divider01", matricula))
+        encabezado = Variables.nombre_conductor + f.poner_espacios(0, len_cabecera - numero_espacios - 1) + "[" + Variables.matricula_camion + "]"
+        senseListCtrl.AddItem(New SensePanelDividerItem("Divider01", encabezado))
         cn = New SqlCeConnection(Variables.connectionString)
         dsInformeRuta = New DataSet
         Try
@@ -227,10 +227,10 @@ Public Partial Class frmInformeRuta
                             longitud_total = len_cabecera - (longitud_codigo + longitud_litros)
                             ' A name of 19 or more characters is cut to 19. A shorter one is
                             ' passed to poner_espacios with 19 - length - 1.
-                            If nombreCompleto.ToString().Length >= longitud_total Then
-                                nombreCompleto = Strings.Left(nombreCompleto.ToString(), longitud_total)
+                            If nombreCompleto.Length >= longitud_total Then
+                                nombreCompleto = Strings.Left(nombreCompleto, longitud_total)
                             Else
-                                nombreCompleto = nombreCompleto.ToString() + f.poner_espacios(0, longitud_total - nombreCompleto.Length - 1)
+                                nombreCompleto = nombreCompleto + f.poner_espacios(0, longitud_total - nombreCompleto.Length - 1)
                             End If
                             oPanelItem1.PrimaryText = String.Format("{0}", "[" + Me.dtInformeRuta.Rows(i)("codigo_ganadero").ToString() + "] " + nombreCompleto + " (" + Me.dtInformeRuta.Rows(i)("litros").ToString().Replace(".", ",") + " lts.)")
 

@@ -110,7 +110,7 @@ Public Class frmIniciarRuta
         senseListCtrl.AddItem(New BribeRia.SenseSDK.SensePanelDividerItem("Divider01", strLineaNombre))
 
         'Ponemos el nombre de la ruta del día con la linea separadora
-        senseListCtrl.AddItem(New BribeRia.SenseSDK.SensePanelDividerItem("Divider02", Variables.nombre_ruta.ToString))
+        senseListCtrl.AddItem(New BribeRia.SenseSDK.SensePanelDividerItem("Divider02", Variables.nombre_ruta))
     End Sub
 
     Private Sub btnIniciarRuta_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnIniciarRuta.Click

@@ -679,7 +679,6 @@ Public Class frmRecogidaDetalle
             Dim re As New Regex("^\d+([.,]{1}\d{1,2})?$") 'Sólo acepta números. Máximo 2 decimales
             Dim toCheckLitros As Match = Nothing
             Dim toCheckTemperatura As Match = Nothing
-            Dim a As New funciones
             codigo_muestra = txtCodMuestra.Text.Trim
             txtCodMuestra.Text = codigo_muestra
             litros = txtLitros.Text.Trim
@@ -687,7 +686,6 @@ Public Class frmRecogidaDetalle
             temperatura_txt = txtTemperatura.Text.Trim
             If temperatura_txt Is Nothing Then temperatura_txt = String.Empty
             txtTemperatura.Text = temperatura_txt
-            a = Nothing
 
             Try
                 toCheckLitros = re.Match(litros)
