@@ -136,8 +136,8 @@ Public Class frmRecogidaDetalle
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub cargar_recogida_detalle()
-        ' The form starts on the Normal keyboard plane, so a numeric plane left active from another screen
-        ' does not carry over.
+        ' The form starts on the Normal keyboard plane, so a numeric plane left active from another
+        ' screen does not carry over.
         If CN50KeyboardPlane.GetCurrentPlane() <> CN50KeyboardPlane.KeyBoardPlanes.Normal Then
             CN50KeyboardPlane.KeyBoardPlane = CN50KeyboardPlane.KeyBoardPlanes.Normal
         End If
@@ -1202,8 +1202,8 @@ Public Class frmRecogidaDetalle
     ''' <remarks></remarks>
     Private Sub teclado_normal()
         Try
-            ' Any plane other than Normal is reset to Normal. Errors are ignored, so a device without this
-            ' keyboard API still works.
+            ' Any plane other than Normal is reset to Normal. Errors are ignored, so a device without
+            ' this keyboard API still works.
             If CN50KeyboardPlane.GetCurrentPlane() <> CN50KeyboardPlane.KeyBoardPlanes.Normal Then
                 CN50KeyboardPlane.KeyBoardPlane = CN50KeyboardPlane.KeyBoardPlanes.Normal
             End If
